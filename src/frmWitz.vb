@@ -595,7 +595,7 @@ Public Class frmWitz
             If oBo Is Nothing Then
                 oNewFin.Status = FinFile.FINStatus.FileValid
                 oNewNode.Checked = False
-                oNewNode.Nodes.Add("Error: " & oNewFin.Msg())
+                oNewNode.Nodes.Add("Error: " & oNewFin.Msg)
             Else
                 oNewNode.Checked = True
                 oNewFin.Support = oBo
