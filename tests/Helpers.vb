@@ -1,34 +1,104 @@
+Imports Ingr.SP3D.Common.Middle
 Imports Ingr.SP3D.Common.Middle.Services
+Imports Ingr.SP3D.Common.Client
+Imports Ingr.SP3D.Common.Client.Services
+Imports S3DObdazo
 
-''' <summary>What the tests share: the example's model and the user's part in the program's dialogs.</summary>
+''' <summary>What the tests share: the example's model and the user's part in the program's forms.</summary>
 Public Module Helpers
   Public ReadOnly Dir As String = AppDomain.CurrentDomain.BaseDirectory
+  Private mFailure As Exception
 
   ''' <summary>Loads the example model afresh and drops what an earlier test stored.</summary>
   Public Sub LoadModel()
     ModelFile.Load(Path.Combine(Dir, "model.xml"))
-    Ingr.SP3D.Common.Client.Services.ClientServiceProvider.SelectSet.SelectedObjects.Clear()
-    File.Delete(S3DObdazo.ModWitz.FullPath("ObdazoConfig.xml"))
+    ClientServiceProvider.SelectSet.SelectedObjects.Clear()
+    File.Delete(ModWitz.FullPath("ObdazoConfig.xml"))
   End Sub
 
-  ''' <summary>Runs the action on the first open form of type T once it shows, as a user would act.</summary>
+  Public Function Model(ByVal sName As String) As BusinessObject
+    Return ModelFile.Objects.First(Function(o) o.Name = sName)
+  End Function
+
+  Public Function NewDir() As String
+    Dim sDir As String = Path.Combine(Path.GetTempPath(), "obdazo-" & Guid.NewGuid().ToString("N"))
+    Directory.CreateDirectory(sDir)
+    Return sDir
+  End Function
+
+  ''' <summary>Runs the action on the first visible form of type T once it shows, as a user
+  ''' would act; a failure in it is thrown again by Rethrow.</summary>
   Public Sub WhenShown(Of T As Form)(ByVal oAction As Action(Of T))
     Dim oTimer As New Timer With {.Interval = 50}
     AddHandler oTimer.Tick, Sub()
                               Dim oForm = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
-                              If oForm Is Nothing Then Exit Sub
+                              If oForm Is Nothing OrElse InLoad() Then Exit Sub
                               oTimer.Stop()
-                              oAction(oForm)
+                              Try
+                                oAction(oForm)
+                              Catch ex As Exception
+                                If mFailure Is Nothing Then mFailure = ex
+                                oForm.Close()
+                              End Try
                             End Sub
     oTimer.Start()
   End Sub
 
-  Public Function Find(Of T As Control)(ByVal oForm As Form, ByVal sName As String) As T
-    Return CType(oForm.Controls.Find(sName, True).First(), T)
+  ''' <summary>True while a form's Load runs, which may hand events on through DoEvents.</summary>
+  Private Function InLoad() As Boolean
+    Return New StackTrace().GetFrames().Any(Function(oFrame) oFrame.GetMethod().Name = "OnLoad")
   End Function
 
-  ''' <summary>Clicks a button of the form, as the user does.</summary>
-  Public Sub Click(ByVal oForm As Form, ByVal sButton As String)
-    Find(Of Button)(oForm, sButton).PerformClick()
+  Public Sub Rethrow()
+    Dim ex As Exception = mFailure
+    mFailure = Nothing
+    If ex IsNot Nothing Then Throw New Exception("Failed in a form", ex)
+  End Sub
+
+  ''' <summary>Acts on frmWitz once it shows and leaves it by Exit, unless the action leaves it hidden.</summary>
+  Public Sub OnForm(ByVal oAction As Action(Of frmWitz))
+    WhenShown(Of frmWitz)(Sub(f)
+                            oAction(f)
+                            If f.Visible Then f.btnExportExit.PerformClick()
+                          End Sub)
+  End Sub
+
+  ''' <summary>Starts the command as the host does and acts on its form.</summary>
+  Public Sub RunCommand(ByVal oAction As Action(Of frmWitz), Optional ByVal sArgument As String = "")
+    OnForm(oAction)
+    CommandManager.StartCommand(New Run, 0, sArgument)
+    Rethrow()
+  End Sub
+
+  Public Function Status(ByVal f As frmWitz) As String
+    Return f.StatusStrip1.Items(0).Text
+  End Function
+
+  ''' <summary>A mouse button released on a control, as the user does it.</summary>
+  Public Sub MouseUp(ByVal oControl As Control, ByVal eButton As MouseButtons)
+    GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+      .Invoke(oControl, {New MouseEventArgs(eButton, 1, 5, 5, 0)})
+  End Sub
+
+  ''' <summary>Chooses an entry of a node's context menu, as the click on the menu item does.</summary>
+  Public Sub Menu(ByVal f As frmWitz, ByVal sHandler As String, ByVal oNode As TreeNode, ByVal sTag As String)
+    Dim oFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+    GetType(frmWitz).GetField("mActiveNode", oFlags).SetValue(f, oNode)
+    GetType(frmWitz).GetMethod(sHandler, oFlags).Invoke(f, {New ToolStripMenuItem With {.Tag = sTag}, EventArgs.Empty})
+  End Sub
+
+  ''' <summary>The file's lines with their runs of blanks folded, for comparing.</summary>
+  Public Function Lines(ByVal sFile As String) As List(Of String)
+    Return File.ReadAllLines(sFile).Select(Function(l) Text.RegularExpressions.Regex.Replace(l.Trim(), "\s+", " ")).ToList()
+  End Function
+
+  ''' <summary>Asserts that the expected lines stand in the file in this order.</summary>
+  Public Sub AssertInOrder(ByVal lLines As List(Of String), ByVal ParamArray asExpected() As String)
+    Dim i As Integer = 0
+    For Each s In asExpected
+      Dim iFound As Integer = lLines.IndexOf(s, i)
+      Assert.True(iFound >= 0, "Missing or out of order: " & s)
+      i = iFound + 1
+    Next
   End Sub
 End Module

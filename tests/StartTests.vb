@@ -8,9 +8,8 @@ Public Class StartTests
     File.WriteAllText(sConfig, "<Configuration><Parameters>" &
       "<Parameter Name=""Editor"" Value=""fromfile""/><Parameter Name=""HelpFile"" Value=""manual.pdf""/>" &
       "</Parameters></Configuration>")
-    WhenShown(Of S3DObdazo.frmWitz)(Sub(f) Click(f, "btnExportExit"))
 
-    CommandManager.StartCommand(New S3DObdazo.Run, 0, "Editor=fromargument")
+    RunCommand(Sub(f) Assert.Equal(4, f.TabControl1.TabPages.Count), "Editor=fromargument")
 
     Dim oValues = XDocument.Load(sConfig).Descendants("Parameter").ToDictionary(Function(p) p.@Name, Function(p) p.@Value)
     Assert.Equal("fromargument", oValues("Editor"))
