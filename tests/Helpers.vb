@@ -28,10 +28,10 @@ Public Module Helpers
 
   ''' <summary>Runs the action on the first visible form of type T once it shows, as a user
   ''' would act; a failure in it is thrown again by Rethrow.</summary>
-  Public Sub WhenShown(Of T As Form)(ByVal oAction As Action(Of T))
+  Public Sub WhenShown(Of T As Form)(ByVal oAction As Action(Of T), Optional ByVal sTypeName As String = "")
     Dim oTimer As New Timer With {.Interval = 50}
     AddHandler oTimer.Tick, Sub()
-                              Dim oForm = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
+                              Dim oForm = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name.Contains(sTypeName))
                               If oForm Is Nothing OrElse InLoad() Then Exit Sub
                               oTimer.Stop()
                               Try
@@ -59,7 +59,9 @@ Public Module Helpers
   Public Sub OnForm(ByVal oAction As Action(Of frmWitz))
     WhenShown(Of frmWitz)(Sub(f)
                             oAction(f)
-                            If f.Visible Then f.btnExportExit.PerformClick()
+                            If Not f.Visible Then Exit Sub
+                            f.TabControl1.SelectedTab = f.Export
+                            f.btnExportExit.PerformClick()
                           End Sub)
   End Sub
 
@@ -68,6 +70,25 @@ Public Module Helpers
     OnForm(oAction)
     CommandManager.StartCommand(New Run, 0, sArgument)
     Rethrow()
+  End Sub
+
+  ''' <summary>The questions the program asked, in turn.</summary>
+  Public ReadOnly Questions As New List(Of String)
+
+  ''' <summary>Answers the program's next message boxes with these buttons, in turn.</summary>
+  Public Sub Answer(ByVal ParamArray asButtons() As String)
+    If asButtons.Length = 0 Then Exit Sub
+    WhenShown(Of Form)(Sub(oBox)
+                         Questions.Add(CStr(oBox.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oBox)))
+                         Answer(asButtons.Skip(1).ToArray())
+                         oBox.Controls.OfType(Of Button)().First(Function(b) b.Text = asButtons(0)).PerformClick()
+                       End Sub, "MessageBox")
+  End Sub
+
+  ''' <summary>Files dropped onto a control, as the user drops them.</summary>
+  Public Sub Drop(ByVal oControl As Control, ByVal ParamArray asFiles() As String)
+    GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+      .Invoke(oControl, {New DragEventArgs(New DataObject(DataFormats.FileDrop, asFiles), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
   End Sub
 
   Public Function Status(ByVal f As frmWitz) As String
