@@ -53,6 +53,7 @@ Public Class Host
     AddHandler ClientServiceProvider.SelectSet.SelectedObjects.Changed, AddressOf SetDirty
     AddHandler ClientServiceProvider.ViewChanged, AddressOf SetDirty
     AddHandler ClientServiceProvider.GraphicViewMgr.ActiveView.Camera.Changed, AddressOf SetDirty
+    AddHandler Application.ThreadException, Sub(s, e) ShowStatus("Command error: " & e.Exception.Message)
     AddHandler CommandManager.StatusMessage, Sub(s) ShowStatus(s)
     AddHandler CommandManager.PromptChanged, Sub(s) If CommandManager.Locating Then ShowStatus(s & " (double click: pick, right click or Esc: back)")
     AddHandler CommandManager.CommandStopped, Sub() ShowStatus("Command stopped.")
@@ -71,13 +72,8 @@ Public Class Host
 
   Private Sub btnRun_Click(sender As Object, e As EventArgs) Handles btnRun.Click
     CommandManager.StartCommand(New S3DObdazo.Run, 0, mArgument)
-    Reenable()
   End Sub
 
-  ''' <summary>Mono leaves the host disabled when the command's modal form ends by hiding itself.</summary>
-  Private Sub Reenable()
-    Enabled = True
-  End Sub
 
   Private Shared Function Describe(oBo As BusinessObject) As String
     Select Case True
@@ -147,23 +143,19 @@ Public Class Host
     Dim oItem = lstModel.GetItemAt(e.X, e.Y)
     If oItem Is Nothing OrElse Not CommandManager.Locating Then Exit Sub
     If Not CommandManager.Pick(oItem.Tag) Then ShowStatus(oItem.Text & " cannot be picked in this step.")
-    Reenable()
   End Sub
 
   Private Sub lstModel_MouseDown(sender As Object, e As MouseEventArgs) Handles lstModel.MouseDown
     If e.Button = MouseButtons.Right AndAlso CommandManager.Locating Then
       CommandManager.MouseDown(GraphicViewManager.GraphicViewEventArgs.MouseButtons.Right)
-      Reenable()
-    End If
+      End If
   End Sub
 
   Private Sub Host_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
     If CommandManager.Locating Then CommandManager.Key(e.KeyValue, True)
-    Reenable()
   End Sub
 
   Private Sub Host_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
     If CommandManager.Locating Then CommandManager.Key(e.KeyValue, False)
-    Reenable()
   End Sub
 End Class

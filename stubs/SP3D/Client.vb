@@ -137,8 +137,12 @@ Namespace Ingr.SP3D.Common.Client
     Public Shared Event PromptChanged(sPrompt As String)
     Public Shared Event CommandStopped()
 
+    Private Shared bIdleHooked As Boolean
+
     Public Shared Sub StartCommand(oCommand As BaseStepCommand, commandID As Integer, argument As Object)
       ActiveCommand = oCommand
+      If Not bIdleHooked Then AddHandler System.Windows.Forms.Application.Idle, AddressOf EnableTopForms
+      bIdleHooked = True
       oCommand.OnStart(commandID, argument)
     End Sub
 
@@ -166,6 +170,16 @@ Namespace Ingr.SP3D.Common.Client
 
     Public Shared Sub Key(iKey As Integer, bDown As Boolean)
       If ActiveCommand IsNot Nothing Then ActiveCommand.Key(iKey, bDown)
+    End Sub
+
+    ''' <summary>Mono leaves a form disabled when a modal dialog above it ends by hiding itself:
+    ''' the topmost visible modal form, or every visible form when none is modal, is enabled.</summary>
+    Private Shared Sub EnableTopForms(sender As Object, e As EventArgs)
+      Dim oForms = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().Where(Function(f) f.Visible).ToList()
+      Dim oTop = oForms.LastOrDefault(Function(f) f.Modal)
+      For Each f In oForms.Where(Function(o) Not o.Enabled AndAlso (oTop Is Nothing OrElse o Is oTop))
+        f.Enabled = True
+      Next
     End Sub
 
     Friend Shared Sub Status(sMsg As String)
