@@ -11,9 +11,17 @@ Public Module Helpers
 
   ''' <summary>Loads the example model afresh and drops what an earlier test stored.</summary>
   Public Sub LoadModel()
+    RemoveHandler Application.ThreadException, AddressOf CommandError
+    AddHandler Application.ThreadException, AddressOf CommandError
     ModelFile.Load(Path.Combine(Dir, "model.xml"))
     ClientServiceProvider.SelectSet.SelectedObjects.Clear()
     File.Delete(ModWitz.FullPath("ObdazoConfig.xml"))
+  End Sub
+
+  ''' <summary>As the host does: a command's error does not end the program.</summary>
+  Public ReadOnly Errors As New List(Of String)
+  Private Sub CommandError(ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)
+    Errors.Add(e.Exception.Message)
   End Sub
 
   Public Function Model(ByVal sName As String) As BusinessObject
@@ -31,7 +39,8 @@ Public Module Helpers
   Public Sub WhenShown(Of T As Form)(ByVal oAction As Action(Of T), Optional ByVal sTypeName As String = "")
     Dim oTimer As New Timer With {.Interval = 50}
     AddHandler oTimer.Tick, Sub()
-                              Dim oForm = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name.Contains(sTypeName))
+                              oSeen.UnionWith(Application.OpenForms.Cast(Of Form)())
+                              Dim oForm = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso f.Enabled AndAlso f.GetType().Name.Contains(sTypeName))
                               If oForm Is Nothing OrElse InLoad() Then Exit Sub
                               oTimer.Stop()
                               Try
@@ -48,6 +57,51 @@ Public Module Helpers
   Private Function InLoad() As Boolean
     Return New StackTrace().GetFrames().Any(Function(oFrame) oFrame.GetMethod().Name = "OnLoad")
   End Function
+
+  ''' <summary>Lets the messages run until the form is enabled again after a dialog above it ended.</summary>
+  Public Sub WaitEnabled(ByVal oForm As Form)
+    Dim dEnd As Date = Now.AddSeconds(10)
+    Do Until oForm.Enabled OrElse Now > dEnd
+      Application.DoEvents()
+      Threading.Thread.Sleep(10)
+    Loop
+  End Sub
+
+  ''' <summary>The forms the tests met, disposed after each test: Mono's finalizer fails on a form with an owner.</summary>
+  Private ReadOnly oSeen As New HashSet(Of Form)
+  Private ReadOnly oUiQueue As New System.Collections.Concurrent.BlockingCollection(Of Action)
+  Private oUiThread As Threading.Thread
+
+  ''' <summary>Runs a test on the one thread that all the tests' windows belong to, as in the host.</summary>
+  Public Sub OnUiThread(ByVal oBody As Action)
+    If oUiThread Is Nothing Then
+      oUiThread = New Threading.Thread(Sub()
+                                         For Each oAction In oUiQueue.GetConsumingEnumerable()
+                                           oAction()
+                                         Next
+                                       End Sub) With {.IsBackground = True}
+      oUiThread.SetApartmentState(Threading.ApartmentState.STA)
+      oUiThread.Start()
+    End If
+    Dim oError As Exception = Nothing
+    Using oDone As New Threading.ManualResetEventSlim
+      oUiQueue.Add(Sub()
+                     Try
+                       oBody()
+                     Catch ex As Exception
+                       oError = ex
+                     Finally
+                       For Each oForm In oSeen.Concat(Application.OpenForms.Cast(Of Form)()).ToList()
+                         oForm.Dispose()
+                       Next
+                       oSeen.Clear()
+                       oDone.Set()
+                     End Try
+                   End Sub)
+      oDone.Wait()
+    End Using
+    If oError IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(oError).Throw()
+  End Sub
 
   Public Sub Rethrow()
     Dim ex As Exception = mFailure
@@ -85,21 +139,42 @@ Public Module Helpers
                        End Sub, "MessageBox")
   End Sub
 
-  ''' <summary>Files dropped onto a control, as the user drops them.</summary>
-  Public Sub Drop(ByVal oControl As Control, ByVal ParamArray asFiles() As String)
-    GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
-      .Invoke(oControl, {New DragEventArgs(New DataObject(DataFormats.FileDrop, asFiles), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
-  End Sub
-
   Public Function Status(ByVal f As frmWitz) As String
     Return f.StatusStrip1.Items(0).Text
   End Function
 
-  ''' <summary>A mouse button released on a control, as the user does it.</summary>
-  Public Sub MouseUp(ByVal oControl As Control, ByVal eButton As MouseButtons)
-    GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
-      .Invoke(oControl, {New MouseEventArgs(eButton, 1, 5, 5, 0)})
+  ''' <summary>Raises a control's event as the user's action does (OnMouseUp, OnDragDrop ...).</summary>
+  Public Sub Raise(ByVal oControl As Control, ByVal sMethod As String, ByVal oArgs As EventArgs)
+    oControl.GetType().GetMethod(sMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oControl, {oArgs})
   End Sub
+
+  Public Function Mouse(ByVal eButton As MouseButtons) As MouseEventArgs
+    Return New MouseEventArgs(eButton, 1, 5, 5, 0)
+  End Function
+
+  ''' <summary>Files dropped onto a control, as the user drops them.</summary>
+  Public Sub Drop(ByVal oControl As Control, ByVal ParamArray asFiles() As String)
+    Raise(oControl, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, asFiles), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+  End Sub
+
+  ''' <summary>In the SelectSystem dialog: chooses the system of that name (the one selected
+  ''' before when Nothing) and presses OK.</summary>
+  Public Function ChooseSystem(ByVal sName As String) As Action(Of SelectSystem)
+    Return Sub(d)
+             Dim oTree = d.Controls.OfType(Of TreeView)().First()
+             If sName IsNot Nothing Then oTree.SelectedNode = FindNode(oTree.Nodes, sName)
+             d.AcceptButton.PerformClick()
+           End Sub
+  End Function
+
+  Public Function FindNode(ByVal oNodes As TreeNodeCollection, ByVal sText As String) As TreeNode
+    For Each oNode As TreeNode In oNodes
+      If oNode.Text = sText Then Return oNode
+      Dim oFound As TreeNode = FindNode(oNode.Nodes, sText)
+      If oFound IsNot Nothing Then Return oFound
+    Next
+    Return Nothing
+  End Function
 
   ''' <summary>Chooses an entry of a node's context menu, as the click on the menu item does.</summary>
   Public Sub Menu(ByVal f As frmWitz, ByVal sHandler As String, ByVal oNode As TreeNode, ByVal sTag As String)

@@ -137,12 +137,15 @@ Namespace Ingr.SP3D.Common.Client
     Public Shared Event PromptChanged(sPrompt As String)
     Public Shared Event CommandStopped()
 
-    Private Shared bIdleHooked As Boolean
+    <ThreadStatic> Private Shared oEnabler As System.Windows.Forms.Timer
 
     Public Shared Sub StartCommand(oCommand As BaseStepCommand, commandID As Integer, argument As Object)
       ActiveCommand = oCommand
-      If Not bIdleHooked Then AddHandler System.Windows.Forms.Application.Idle, AddressOf EnableTopForms
-      bIdleHooked = True
+      If oEnabler Is Nothing Then
+        oEnabler = New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler oEnabler.Tick, AddressOf EnableTopForms
+        oEnabler.Start()
+      End If
       oCommand.OnStart(commandID, argument)
     End Sub
 

@@ -1,0 +1,140 @@
+Imports Ingr.SP3D.Common.Middle
+Imports Ingr.SP3D.Common.Middle.Services
+Imports Ingr.SP3D.Common.Client
+Imports Ingr.SP3D.Common.Client.Services
+Imports Ingr.SP3D.Support.Middle
+Imports S3DObdazo
+
+Public Class ConfigurationTests
+  Private Shared Sub SelectRow(ByVal p As frmParameter, ByVal sName As String)
+    p.lstParams.SelectedItems.Clear()
+    p.lstParams.Items(sName).Selected = True
+  End Sub
+
+  ''' <summary>Edits the selected row in the edit dialog, as the user does.</summary>
+  Private Shared Sub EditRow(ByVal p As frmParameter, ByVal sName As String, ByVal oEdit As Action(Of frmParamsEdit2))
+    SelectRow(p, sName)
+    WhenShown(oEdit)
+    p.btnEdit.PerformClick()
+    WaitEnabled(p)
+  End Sub
+
+  <Fact>
+  Public Sub TheEditorAppliesValuesToTheirOwnersAndTheyLastIntoTheNextStart()
+    OnUiThread(Sub()
+      LoadModel()
+      Questions.Clear()
+      Dim asSeen As New List(Of String)
+      RunCommand(Sub(f)
+                   f.TabControl1.SelectedTab = f.TabConfig
+                   WhenShown(Of frmParameter)(Sub(p)
+                                                SelectRow(p, "RemoveOldComponents")
+                                                Raise(p.lstParams, "OnDoubleClick", EventArgs.Empty)
+                                                EditRow(p, "CommitIntervall", Sub(e)
+                                                                                e.txtBox1.Text = "abc"
+                                                                                Answer("OK")
+                                                                                e.btnOK.PerformClick()
+                                                                                e.txtBox1.Text = "7"
+                                                                                e.btnOK.PerformClick()
+                                                                              End Sub)
+                                                EditRow(p, "ErrorLevel", Sub(e)
+                                                                           asSeen.Add(String.Join("|", e.cmbBox1.Items.Cast(Of String)))
+                                                                           e.cmbBox1.Text = "Debug"
+                                                                           e.btnOK.PerformClick()
+                                                                         End Sub)
+                                                Answer("OK")
+                                                p.btnSave.PerformClick()
+                                                p.btnApply.PerformClick()
+                                                asSeen.Add(f.ChkRemoveOld.Checked & " " & f.CommitIntervall & " " & gFrmLog.ErrorLevel)
+                                                p.btnOk.PerformClick()
+                                              End Sub)
+                   f.btnEditConfig.PerformClick()
+                   WaitEnabled(f)
+                   WhenShown(Of frmParameter)(Sub(p)
+                                                SelectRow(p, "RemoveOldComponents")
+                                                Raise(p.lstParams, "OnDoubleClick", EventArgs.Empty)
+                                                p.btnCancel.PerformClick()
+                                              End Sub)
+                   Raise(f.StatusStrip1, "OnMouseDoubleClick", Mouse(MouseButtons.Right))
+                   WaitEnabled(f)
+                   asSeen.Add(CStr(f.ChkRemoveOld.Checked))
+                 End Sub)
+      RunCommand(Sub(f) asSeen.Add(f.ChkRemoveOld.Checked & " " & f.CommitIntervall))
+
+      Assert.Equal({FrmLog.ErrorLevelNames("|"), "True 7 Debug", "True", "True 7"}, asSeen)
+      Assert.Equal(2, Questions.Count)
+      Assert.StartsWith("Some Properties are changed.", Questions(1))
+    End Sub)
+  End Sub
+
+  <Fact>
+  Public Sub TheTestTabPlacesASupportEveryHalfMetreAlongTheSelectedFeature()
+    OnUiThread(Sub()
+      LoadModel()
+      Questions.Clear()
+      Dim oSelected = ClientServiceProvider.SelectSet.SelectedObjects
+      Dim asSeen As New List(Of String)
+      Dim asIDs() As String = Nothing
+      RunCommand(Sub(f)
+                   f.TabControl1.SelectedTab = f.TabTest
+                   Answer("OK")
+                   f.btnCreateSupports.PerformClick()
+                   oSelected.Add(Model("S-1"))
+                   Answer("OK")
+                   f.btnCreateSupports.PerformClick()
+                   oSelected.Clear()
+                   oSelected.Add(Model("P-100-1-SF1"))
+                   WhenShown(ChooseSystem("HS-100"))
+                   f.btnCreateSupports.PerformClick()
+                   asSeen.Add(Status(f))
+                   asIDs = gParameters.TestSupports.Split(","c)
+                   f.btnTestClear.PerformClick()
+                   asSeen.Add(Status(f) & gParameters.TestSupports)
+                 End Sub)
+      ClientServiceProvider.TransactionMgr.Abort()
+
+      Assert.Equal({"No Piping feature selected!", "No Piping straight feature selected!"}, Questions)
+      Assert.Equal({"20 Supports placed.", "Test Supports cleared."}, asSeen)
+      Dim oSupports = asIDs.Select(Function(s) CType(ModelFile.Find(s), DesignSupport)).ToList()
+      Assert.Equal(Enumerable.Range(1, 20).Select(Function(i) ModWitz.PosToString(New Position(i * 0.5, 0, 3))), oSupports.Select(Function(s) ModWitz.PosToString(s.SupportPosition)))
+      Assert.Equal(23, CType(Model("HS-100"), ISystem).SystemChildren.Count)
+    End Sub)
+  End Sub
+
+  <Fact>
+  Public Sub TheLogShowsSortsHidesAndWritesEachEntryToItsFile()
+    OnUiThread(Sub()
+      LoadModel()
+      Dim sLog As String = Path.Combine(NewDir(), "obdazo.log")
+      Dim asSeen As New List(Of String)
+      RunCommand(Sub(f)
+                   f.btnExportLog.PerformClick()
+                   asSeen.Add(Status(f))
+                   gFrmLog.LogPath = sLog
+                   gFrmLog.Output("beta", FrmLog.ErrorStates.ES_Error)
+                   gFrmLog.Output("alpha", FrmLog.ErrorStates.ES_Warning)
+                   gFrmLog.ErrorLevel = "Error"
+                   gFrmLog.Output("gamma", FrmLog.ErrorStates.ES_Warning)
+                   WhenShown(Of FrmLog)(Sub(l)
+                                          Raise(l.lstLog, "OnColumnClick", New ColumnClickEventArgs(5))
+                                          asSeen.Add(String.Join(",", l.lstLog.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text)))
+                                          Raise(l.lstLog, "OnColumnClick", New ColumnClickEventArgs(5))
+                                          asSeen.Add(String.Join(",", l.lstLog.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text)))
+                                          l.btnCancel.PerformClick()
+                                        End Sub)
+                   Raise(f.StatusStrip1, "OnMouseDoubleClick", Mouse(MouseButtons.Left))
+                   WaitEnabled(f)
+                   asSeen.Add(CStr(gFrmLog.Visible))
+                 End Sub)
+
+      Assert.Equal("No messages.", asSeen(0))
+      Assert.StartsWith("alpha,beta,Start Logging ", asSeen(1))
+      Assert.EndsWith(",beta,alpha", asSeen(2))
+      Assert.Equal("False", asSeen(3))
+      Dim asLines = File.ReadAllLines(sLog)
+      Assert.Equal(3, asLines.Length)
+      Assert.EndsWith(vbTab & "beta", asLines(1))
+      Assert.Contains("Warning", asLines(2))
+    End Sub)
+  End Sub
+End Class
