@@ -137,4 +137,70 @@ Public Class ConfigurationTests
       Assert.Contains("Warning", asLines(2))
     End Sub)
   End Sub
+  <Fact>
+  Public Sub TheLogKeepsEntriesUpToItsLevelAndOfItsDebugModes()
+    OnUiThread(Sub()
+      Using oLog As New FrmLog(FrmLog.Media.Form)
+        oLog.ErrorLevel = "war"
+        oLog.DebugMode = "a-c"
+        oLog.Output("warning", FrmLog.ErrorStates.ES_Warning)
+        oLog.Output("information", FrmLog.ErrorStates.ES_Informational)
+        oLog.Output("debug bc", FrmLog.ErrorStates.ES_Warning, "bc")
+        oLog.Output("debug ad", FrmLog.ErrorStates.ES_Warning, "ad")
+        Assert.Equal({"Warning", "abc"}, {oLog.ErrorLevel, oLog.DebugMode})
+        Assert.Equal({"warning", "debug bc"}, oLog.lstLog.Items.Cast(Of ListViewItem).Skip(1).Select(Function(i) i.SubItems(5).Text))
+        Assert.Equal({FrmLog.ErrorStates.ES_Tracking, CType(256, FrmLog.ErrorStates), FrmLog.ErrorStates.ES_Debug},
+                     {FrmLog.ErrorLevelNumber("x"), FrmLog.ErrorLevelNumber("256"), FrmLog.ErrorLevelNumber("debug")})
+      End Using
+    End Sub)
+  End Sub
+
+  <Fact>
+  Public Sub TheLogWritesItsXmlFileAndWorksheetAndTakesInFilesAndStatistics()
+    OnUiThread(Sub()
+      Dim sDir As String = NewDir()
+      Dim sXml As String = Path.Combine(sDir, "log.xml")
+      Dim sInput As String = Path.Combine(sDir, "input.txt")
+      File.WriteAllLines(sInput, {"first line", "second line"})
+      Dim oSheet As New Sheet
+      Environment.SetEnvironmentVariable("TEMP", sDir)
+      Using oLog As New FrmLog(FrmLog.Media.Form Or FrmLog.Media.XMLFile)
+        oLog.XMLLogPath("") = sXml
+        oLog.ExcelSheet = oSheet
+        oLog.Output("broken", FrmLog.ErrorStates.ES_Error)
+        oLog.AddFile(sInput)
+        oLog.ErrorStatistic()
+        oLog.XMLLogPath("") = ""
+        oLog.FinalSave()
+      End Using
+
+      Dim oEntries = XDocument.Load(sXml).Root.Element("ENTRIES").Elements().ToList()
+      Assert.Equal({"General", "Error", "Informational", "Informational", "Informational", "Informational", "Informational"}, oEntries.Select(Function(e) e.Name.LocalName))
+      Assert.Equal({"broken", "first line", "second line", "Error Messages:", "1 Errors."}, oEntries.Skip(1).Take(5).Select(Function(e) e.Value.Trim()))
+      Assert.Equal({"Error", "broken"}, {oSheet.Values("5,2").Text, oSheet.Values("5,6").Text})
+      Assert.NotNull(oSheet.Values("5,2").Interior.Color)
+      Assert.Equal("first line", oSheet.Values("6,6").Text)
+      Assert.Contains("Error Messages:", File.ReadAllText(Path.Combine(sDir, "S3DObdazo.log")))
+    End Sub)
+  End Sub
+
+  <Fact>
+  Public Sub HelpOpensThePageOfItsTabAndItsPdfButtonReportsAMissingManual()
+    OnUiThread(Sub()
+      LoadModel()
+      Questions.Clear()
+      Dim asSeen As New List(Of String)
+      RunCommand(Sub(f)
+                   WhenShown(Of frmHelp)(Sub(h)
+                                           asSeen.Add(h.HelpTyp)
+                                           Answer("OK")
+                                           h.btnPDF.PerformClick()
+                                           h.btnCancel.PerformClick()
+                                         End Sub)
+                   f.btnHelpExport.PerformClick()
+                 End Sub, "HelpFile=missing.pdf")
+      Assert.Equal({"Export"}, asSeen)
+      Assert.Equal({"Help file not found: " & ModWitz.FullPath("missing.pdf")}, Questions)
+    End Sub)
+  End Sub
 End Class

@@ -198,3 +198,51 @@ Public Module Helpers
     Next
   End Sub
 End Module
+
+''' <summary>A worksheet as a caller hands it to the log: late-bound Cells, Range and Find as a
+''' spreadsheet's, keeping what the log writes.</summary>
+Public Class Sheet
+  Public ReadOnly Values As New Dictionary(Of String, SheetCell)
+
+  Public Property Cells(ByVal iRow As Integer, ByVal iCol As Integer) As Object
+    Get
+      Dim sKey As String = iRow & "," & iCol
+      If Not Values.ContainsKey(sKey) Then Values(sKey) = New SheetCell
+      Return Values(sKey)
+    End Get
+    Set(ByVal value As Object)
+      CType(Cells(iRow, iCol), SheetCell).Value = value
+    End Set
+  End Property
+
+  Public ReadOnly Property Cells As Sheet
+    Get
+      Return Me
+    End Get
+  End Property
+
+  ''' <summary>The last used cell; Nothing on an empty sheet.</summary>
+  Public Function Find(ByVal oWhat As Object, Optional ByVal oAfter As Object = Nothing, Optional ByVal oLookIn As Object = Nothing,
+                       Optional ByVal oLookAt As Object = Nothing, Optional ByVal oOrder As Object = Nothing, Optional ByVal oDirection As Object = Nothing) As Object
+    Return Nothing
+  End Function
+
+  Public Function Range(ByVal sAddress As String) As Object
+    Return Cells(1, 1)
+  End Function
+End Class
+
+Public Class SheetCell
+  Public Value As Object
+  Public NumberFormat As Object
+  Public ReadOnly Interior As New SheetInterior
+  Public ReadOnly Property Text As String
+    Get
+      Return If(Value Is Nothing, "", CStr(Value))
+    End Get
+  End Property
+End Class
+
+Public Class SheetInterior
+  Public Color As Object
+End Class
