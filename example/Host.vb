@@ -31,7 +31,6 @@ Public Class Host
   Public Sub New()
     Text = "SP3D stand-in - " & ModelFile.PlantName
     ClientSize = New Size(900, 560)
-    KeyPreview = True
     btnRun.SetBounds(8, 8, 220, 30)
     btnRun.Text = "Run S3DObdazo"
     lblView.SetBounds(240, 8, 650, 30)
@@ -151,11 +150,11 @@ Public Class Host
       End If
   End Sub
 
-  Private Sub Host_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+  Private Sub lstModel_KeyDown(sender As Object, e As KeyEventArgs) Handles lstModel.KeyDown
     If CommandManager.Locating Then CommandManager.Key(e.KeyValue, True)
   End Sub
 
-  Private Sub Host_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
+  Private Sub lstModel_KeyUp(sender As Object, e As KeyEventArgs) Handles lstModel.KeyUp
     If CommandManager.Locating Then CommandManager.Key(e.KeyValue, False)
   End Sub
 End Class
