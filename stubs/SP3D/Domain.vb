@@ -213,9 +213,9 @@ Namespace Ingr.SP3D.Support.Middle
     End Property
     Public Overrides ReadOnly Property Range As RangeBox
       Get
-        Dim r = MyBase.Range
-        If AssemblyChildren.Count = 0 Then Return New RangeBox(New Position(SupportPosition), New Position(SupportPosition))
-        Return Box({r.Low, r.High, SupportPosition})
+        Dim lPos As New List(Of Position) From {SupportPosition}
+        If AssemblyChildren.Count > 0 Then lPos.AddRange({MyBase.Range.Low, MyBase.Range.High})
+        Return Box(lPos)
       End Get
     End Property
 
