@@ -74,7 +74,7 @@ Public Class FinFileExport
                     sw.WriteLine(" SPRINGRATE_G  " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "SPRINGRATE_G", 1, 0))
                     sw.WriteLine(" FH_TYP        " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "FH_TYP", 1, 0))
                     sw.WriteLine(" SUPPORTOBID   " & CType(m_DesignSupport, BusinessObject).ObjectID.ToString)
-                    sw.WriteLine("END PROJECT-DATA")
+                    sw.WriteLine("END ASSEMBLY-DATA")
 
                     sw.WriteLine("BEGIN LOC-PLAN")
                     sw.WriteLine("END LOC-PLAN")
@@ -382,10 +382,10 @@ Public Class FinFileExport
             Dim iminDistZ2 As Long = 0
 
             Dim newDist As Double
-            ' Picks the two start points with the smallest Z, whichever side of the section the
-            ' support lies on.
+            ' Picks the two start points nearest to the support in Z: the lowest when the support
+            ' lies below the section (iVerz 1), the highest when it lies above (iVerz -1).
             For i As Integer = 1 To 9
-                newDist = StartPoints(i).Z
+                newDist = StartPoints(i).Z * iVerz
                 If newDist < minDist Then
                     If iminDistZ2 = 0 Then
                         iminDistZ2 = iminDist1

@@ -20,11 +20,11 @@ Public Class ExportTests
       Assert.Equal("1 supports written.", sStatus)
       AssertInOrder(Lines(Path.Combine(sDir, "5A1E0000000040008000000000000102.fin")),
         "PROJNAME DemoPlant", "PIPENAME P-100-1", "NAME S-2", "LK_Typ Federhaenger", "LOAD-TYPE 2/4",
-        "SUPPORTOBID {5A1E0000-0000-4000-8000-000000000102}",
+        "SUPPORTOBID {5A1E0000-0000-4000-8000-000000000102}", "END ASSEMBLY-DATA", "BEGIN LOC-PLAN",
         "UOM IN", "DIA 4.000", "POD 114.300", "INSULAT 50.000", "MEDTEMP 200.000",
         "PIPECENTERX 5000.000", "PIPECENTERY 0.000", "PIPECENTERZ 3000.000", "FLOWDIRECTION 1",
         "PIPEORIENT 1.000 0.000 0.000", "FORCE_ALL 12.4 CP",
-        "Ba1X 5000.000", "Ba1Y 0.000", "Ba1Z 2340.000", "BS1 HEB160", "BK1 8", "BA1 0.000",
+        "Ba1X 5000.000", "Ba1Y 0.000", "Ba1Z 2500.000", "BS1 HEB160", "BK1 8", "BA1 0.000",
         "BW1Start 5000.000 -1000.000 2500.000", "BW1End 5000.000 1000.000 2500.000",
         "Ba2X 5000.000", "Ba2Y 0.000", "Ba2Z 3800.000", "BS2 IPE200", "BK2 2", "BA2 90.000",
         "BW2CP1Start 4950.000 -1000.000 3800.000", "BW2CP1End 4950.000 1000.000 3800.000",
@@ -54,7 +54,7 @@ Public Class ExportTests
       AssertInOrder(Lines(sFile), "LOAD-TYPE 1/4", "Ba1X 2000.000", "Ba1Y 0.000", "Ba1Z 2500.000", "BS1 HEB200")
       gParameters.UseProjection = False
       Dim oWithout As New FinFileExport(Model("S-1"), sFile, New TreeNode, sError)
-      AssertInOrder(Lines(sFile), "Ba1X 2000.000", "Ba1Y 0.000", "Ba1Z 2300.000")
+      AssertInOrder(Lines(sFile), "Ba1X 2000.000", "Ba1Y 0.000", "Ba1Z 2500.000")
       Assert.Equal("", sError)
     End Sub)
   End Sub
