@@ -153,9 +153,7 @@ Public Class frmWitz
                 ToolStripStatusLabel1.Text = "Select a directory first!"
                 Exit Sub
             End If
-            ' The file name is built by plain concatenation, so the directory needs a trailing
-            ' separator. Writing it back into the text box also gives later context-menu paths the
-            ' separator.
+            ' The directory gets a trailing separator, written back into the text box.
             If Not txtExportDir.Text.EndsWith("\") Then txtExportDir.Text &= "\"
             If Not Directory.Exists(txtExportDir.Text) Then
                 ToolStripStatusLabel1.Text = "Directory does not exist: " & txtExportDir.Text
@@ -188,8 +186,9 @@ Public Class frmWitz
 
     ''' <summary>
     ''' Must build the same name as WriteFinFile, otherwise "View File" looks for a file that was
-    ''' never written. sDir must already end with a separator. Example in UseName mode: sDir
-    ''' "C:\out\" and a support shown as "S-1" give "C:\out\S-1.fin".
+    ''' never written. Path.Combine adds the separator that a folder from the dialog lacks.
+    ''' Example in UseName mode: sDir "C:\out" or "C:\out\" and a support shown as "S-1" give
+    ''' "C:\out\S-1.fin".
     ''' </summary>
     Private Function CreateFinFileName(oNode As TreeNode, sDir As String) As String
         Dim oBo As BusinessObject = oNode.Tag
@@ -202,7 +201,7 @@ Public Class frmWitz
             Case Else
                 sFile = ObidString(oBo)
         End Select
-        Dim sFName As String = sDir & sFile & ".fin"
+        Dim sFName As String = Path.Combine(sDir, sFile & ".fin")
 
         Return sFName
     End Function
@@ -219,7 +218,7 @@ Public Class frmWitz
                 Case Else
                     sFile = ObidString(oBo)
             End Select
-            Dim sFName As String = sDir & sFile & ".fin"
+            Dim sFName As String = Path.Combine(sDir, sFile & ".fin")
             ' Old result lines are removed so the node shows only the outcome of this run.
             oNode.Nodes.Clear()
             Dim sError As String = ""
@@ -724,6 +723,8 @@ Public Class frmWitz
                         ToolStripStatusLabel1.Text = oNode.Text
                         Application.DoEvents()
                         If InterruptRequested = MyInterrupts.InterruptRequested Then
+                            ' Parts made since the last commit are dropped, as after a No.
+                            ClientServiceProvider.TransactionMgr.Abort()
                             ToolStripStatusLabel1.Text = "Aborted.."
                             Exit Sub
                         End If

@@ -135,7 +135,7 @@ Public Class ExportTests
       Dim oCamera = ClientServiceProvider.GraphicViewMgr.ActiveView.Camera
       RunCommand(Sub(f)
                    Dim oNode As TreeNode = f.trvExport.Nodes(0)
-                   f.txtExportDir.Text = sDir & "/"
+                   f.txtExportDir.Text = sDir
                    Menu(f, "menuChoiceExport", oNode, "hilite")
                    Assert.Contains(Model("S-2"), HiliterBase.Active.SelectMany(Function(h) h.HilitedObjects))
                    ClientServiceProvider.SelectSet.SelectedObjects.Clear()

@@ -182,9 +182,16 @@ Public Class ImportTests
                    Drop(f.trvFINFiles, sNothing)
                    f.btnImport.PerformClick()
                    asStatus.Add(Status(f))
+                   f.btnRemoveFile.PerformClick()
+                   f.CommitIntervall = 0
+                   Drop(f.trvFINFiles, sFirst, sSecond)
+                   ' The user presses Cancel while the second file is read.
+                   AddHandler f.StatusStrip1.Items(0).TextChanged, Sub() If Status(f) = sSecond Then f.btnExitImport.PerformClick()
+                   f.btnImport.PerformClick()
+                   asStatus.Add(Status(f))
                  End Sub)
       Assert.Equal({"2 parts created so far." & vbCrLf & "Do you want to Commit the Changes?"}, Questions)
-      Assert.Equal({"Aborted.", "0 Parts created."}, asStatus)
+      Assert.Equal({"Aborted.", "0 Parts created.", "Aborted.."}, asStatus)
       Assert.Equal(iCount, ModelFile.Objects.Count)
       Assert.Empty(Components("S-3"))
     End Sub)
