@@ -60,6 +60,23 @@ Public Class ImportTests
   End Sub
 
   <Fact>
+  Public Sub AValveClampEndsWithItsRoutePortOnThePointOfTheFile()
+    OnUiThread(Sub()
+      Dim oModel = XDocument.Load(Path.Combine(Dir, "model.xml"))
+      oModel.Root.Element("catalog").Add(XElement.Parse("<part name=""WZN_VKK_25_0001"" bom=""VKK 25 clamp"" low=""-0.05 -0.05 -0.1"" high=""0.05 0.05 0.1"">" &
+        "<port name=""Route"" offset=""0 0 -0.05""/><port name=""Hole1"" offset=""0 0 0.1""/></part>"))
+      Dim sModel As String = Path.Combine(NewDir(), "model.xml")
+      oModel.Save(sModel)
+      ModelFile.Load(sModel)
+      gParameters = New ModWitz.MyParameters()
+      Dim sFile As String = Stk(NewDir(), "vkk.stk", Model("S-3").ObjectID, {"1 ; 1 ; VKK 25.1-9"}, "1 ; 0 ; 1 ; 0 ; 0 ; 0 ; 3000 ; 0")
+      Dim iErr As Integer = 0, iOK As Integer = 0
+      Assert.Equal(1, New FinFile(New TreeNode, sFile).CreateParts(iErr, iOK, False))
+      Assert.Equal("8.000, 0.000, 3.000", Ports(Components("S-3")(0))("Route"))
+    End Sub)
+  End Sub
+
+  <Fact>
   Public Sub CatalogNamesAreBuiltByTheMakersFamilyRules()
     OnUiThread(Sub()
       LoadModel()
