@@ -333,7 +333,7 @@ Public Class FrmLog
                     ' replayed into it.
                     My.Computer.FileSystem.WriteAllText(mLogPath, "", False)
                     mLogWhere = mLogWhere Or Media.File
-                    CopyFirstLines()
+                    CopyFirstLines(Media.File)
                     mbLogSaved = True
                 Catch ex As Exception
                     ' On failure the file target is switched off and the error is logged to the
@@ -435,7 +435,7 @@ Public Class FrmLog
                 ' with an empty log area.
                 ClearSheet(mExcelSheet, mlStartRow, True)
             End If
-            If AddFirstLines Then CopyFirstLines()
+            If AddFirstLines Then CopyFirstLines(Media.Sheet)
         End If
     End Sub
 
@@ -785,7 +785,7 @@ Public Class FrmLog
                 End While
             End Using
         Catch ex As Exception
-            Output("Error reading file: " & sPath & ": " & ex.Message, -1, CStr(ErrorStates.ES_Error))
+            Output("Error reading file: " & sPath & ": " & ex.Message, ErrorStates.ES_Error)
         End Try
     End Sub
 
@@ -803,7 +803,7 @@ Public Class FrmLog
             ' fixRight pads counts to 8 characters so the numbers line up, for example "      12".
             If ErrorMessages(ErrorStates.ES_Fatal) > 0 Then Output(fixRight(ErrorMessages(ErrorStates.ES_Fatal), 8, " ") & " Fatal Errors.", ErrorStates.ES_Informational)
             If ErrorMessages(ErrorStates.ES_Error) > 0 Then Output(fixRight(ErrorMessages(ErrorStates.ES_Error), 8, " ") & " Errors.", ErrorStates.ES_Informational)
-            If ErrorMessages(ErrorStates.ES_Tracking) > 0 Then Output(fixRight(ErrorMessages(ErrorStates.ES_Tracking), 8, " ") & " Tracking Errors(Program Aborts).", , vbTab)
+            If ErrorMessages(ErrorStates.ES_Tracking) > 0 Then Output(fixRight(ErrorMessages(ErrorStates.ES_Tracking), 8, " ") & " Tracking Errors(Program Aborts).", ErrorStates.ES_Informational)
             If ErrorMessages(ErrorStates.ES_Warning) > 0 Then Output(fixRight(ErrorMessages(ErrorStates.ES_Warning), 8, " ") & " Warnings.", ErrorStates.ES_Informational)
 
             Output("---------------------------------------------------------------", ErrorStates.ES_Informational)
@@ -930,6 +930,7 @@ Public Class FrmLog
         If keySftware IsNot Nothing Then
             ' GetValue("") reads the key's default value. "" is returned when no key is found.
             FindSP3dVersion = keySftware.GetValue("")
+            keySftware.Close()
         End If
 
         Return FindSP3dVersion
@@ -952,11 +953,11 @@ Public Class FrmLog
         expandDebugMode = sIn
 
         ' Each "-" between two characters is replaced by the characters between them, so "a-d"
-        ' gives "abcd". A descending pair or a trailing "-" only loses the dash, so "d-a" gives
-        ' "da".
+        ' gives "abcd". A descending pair or a leading or trailing "-" only loses the dash, so
+        ' "d-a" gives "da".
         Dim o As Integer = InStr(expandDebugMode, "-")
         While o > 0
-            Start = Mid(expandDebugMode, o - 1, 1)
+            Start = If(o > 1, Mid(expandDebugMode, o - 1, 1), "")
             sEnd = Mid(expandDebugMode, o + 1, 1)
             If Start <> "" And sEnd <> "" And Start < sEnd Then
                 Start = Chr(Asc(Start) + 1)
@@ -997,7 +998,7 @@ Public Class FrmLog
             Exit Sub
         End Try
 
-        If LastRow > lStartRow Then
+        If LastRow >= lStartRow Then
             oSheet.Rows(lStartRow & ":" & LastRow).Clear()
             'entfernt alle Informationen über lStartRow
             If blnDelete Then
@@ -1050,7 +1051,7 @@ Public Class FrmLog
         End If
     End Sub
 
-    Private Sub CopyFirstLines()
+    Private Sub CopyFirstLines(ByVal eTarget As Media)
         Dim i As Integer
         Dim svWhere As Media
         Const toClear As Integer = Media.Form
@@ -1058,12 +1059,13 @@ Public Class FrmLog
 
         svWhere = mLogWhere
 
-        ' Form is cleared during the replay so the entries being read from lstLog are not added to
-        ' it again. The saved targets are restored afterwards.
-        mLogWhere = mLogWhere And Not toClear
+        ' Only eTarget, the target just added, stays on during the replay, so the other targets
+        ' do not receive the entries twice. Form is cleared so the entries being read from lstLog
+        ' are not added to it again. The saved targets are restored afterwards.
+        mLogWhere = mLogWhere And eTarget And Not toClear
 
-        ' Every tagged entry is written again to all other enabled targets, so an attached sheet
-        ' or XML file also receives the copies.
+        ' Every tagged entry is written again, so a new log file or an attached sheet also
+        ' receives the earlier entries.
         For i = 0 To lstLog.Items.Count - 1
             entry = CType(lstLog.Items(i).Tag, Entry)
             If entry IsNot Nothing Then
@@ -1221,7 +1223,7 @@ Public Class FrmLog
                     oCell = mExcelSheet.cells(mlCurRow, mExcelColSeverity)
                     oCell.interior.color = RGB(255, 160, 160)
                 End If
-                mExcelSheet.cells(mlCurRow, mExcelColSeverity) = oEntry.sSeverity
+                If Not bMultiColumns Then mExcelSheet.cells(mlCurRow, mExcelColSeverity) = oEntry.sSeverity
             End If
             If mExcelColDebug > 0 And (mLogFields And Fields.Debug) <> 0 Then
                 mExcelSheet.Cells(mlCurRow, mExcelColDebug) = oEntry.sDebug
@@ -1326,13 +1328,13 @@ Public Class FrmLog
             End If
 
             If (mLogFields And Fields.Reference1) <> 0 Then
-                strLine.AppendLine("ref1=" & Chr(34))
+                strLine.Append("ref1=" & Chr(34))
                 strLine.Append(formatXMLText(oEntry.sRef1))
                 strLine.Append(Chr(34) & " ")
             End If
 
             If (mLogFields And Fields.Reference2) <> 0 Then
-                strLine.AppendLine("ref2=" & Chr(34))
+                strLine.Append("ref2=" & Chr(34))
                 strLine.Append(formatXMLText(oEntry.sRef2))
                 strLine.Append(Chr(34) & " ")
             End If
@@ -1457,8 +1459,9 @@ Public Class FrmLog
                 Dim e1 As Entry = CType(CType(x, ListViewItem).Tag, Entry)
                 Dim e2 As Entry = CType(CType(y, ListViewItem).Tag, Entry)
                 ' CInt(True) is -1 in Visual Basic, so an earlier entry gives -1 and a later or
-                ' equal one gives 1. Equal times never compare as 0.
-                r = CInt(DateTime.Compare(e1.oTime, e2.oTime) < 0)
+                ' equal one gives 1. Equal times never compare as 0. A continuation row has no
+                ' Entry and counts as the earliest time, as its empty date text does.
+                r = CInt(DateTime.Compare(If(e1 Is Nothing, DateTime.MinValue, e1.oTime), If(e2 Is Nothing, DateTime.MinValue, e2.oTime)) < 0)
                 If r = 0 Then
                     ' using either lower 0 or higher 1 seems to confuse the Windows sort ...
                     r = 1
