@@ -11,6 +11,7 @@ Public Class frmParamsEdit2
   Dim myOp As frmParameter.lParameter
 
   Dim mySp3dUnit As frmParameter.Sp3dUnit ' Values of SP3D Unit Settings or nothing
+  Dim Sp3dUnitAtStart As frmParameter.Sp3dUnit ' Copy of the units as passed in, put back by Cancel
   ''' <summary>
   ''' ORed into Edit's result, so a unit change alone counts as a modification.
   ''' </summary>
@@ -41,6 +42,7 @@ Public Class frmParamsEdit2
       Edit = -1
       myOp = oP
       mySp3dUnit = oSp3dUnit
+      If oSp3dUnit IsNot Nothing Then Sp3dUnitAtStart = New frmParameter.Sp3dUnit(oSp3dUnit)
       bUnitModified = False
 
       oRichText = Nothing
@@ -278,6 +280,7 @@ Public Class frmParamsEdit2
     If EnumAsCheckBox Then
       DisplayEnumWithCheckbox(cmbBox1.Text)
     End If
+    If oRichText IsNot Nothing Then oRichText.Text = cmbBox1.Text
 
   End Sub
 
@@ -343,8 +346,9 @@ Public Class frmParamsEdit2
 
     ' Additional checks for Sp3d Unit Settings
     If Not mySp3dUnit Is Nothing Then
-      Dim iChangeValue As Short = txtDecimalPlaces.Text
-      If iChangeValue <> mySp3dUnit.dDecimalPlaces Then
+      ' Text that is not a whole number, such as "" or "-", leaves the decimal places as they are.
+      Dim iChangeValue As Short
+      If Short.TryParse(txtDecimalPlaces.Text, iChangeValue) AndAlso iChangeValue <> mySp3dUnit.dDecimalPlaces Then
         bUnitModified = True
         mySp3dUnit.dDecimalPlaces = iChangeValue
       End If
@@ -357,6 +361,14 @@ Public Class frmParamsEdit2
   End Sub
 
   Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+    ' The unit combos change the caller's units at once, so Cancel puts them back.
+    If mySp3dUnit IsNot Nothing Then
+      mySp3dUnit.iPrimaryUnit = Sp3dUnitAtStart.iPrimaryUnit
+      mySp3dUnit.iSecondaryUnit = Sp3dUnitAtStart.iSecondaryUnit
+      mySp3dUnit.iTertiaryUnit = Sp3dUnitAtStart.iTertiaryUnit
+      mySp3dUnit.dDecimalPlaces = Sp3dUnitAtStart.dDecimalPlaces
+      bUnitModified = False
+    End If
     Me.Hide()
   End Sub
 
@@ -394,8 +406,10 @@ Public Class frmParamsEdit2
         With SaveFileDialog1
           .Filter = myOp.sCodelist.Substring(myOp.sCodelist.IndexOf("|") + 1)
           .FilterIndex = 1
-          .InitialDirectory = System.IO.Path.GetDirectoryName(OriginalValue)
-          .FileName = System.IO.Path.GetFileName(OriginalValue)
+          If OriginalValue.Length > 0 Then
+            .InitialDirectory = System.IO.Path.GetDirectoryName(OriginalValue)
+            .FileName = System.IO.Path.GetFileName(OriginalValue)
+          End If
           .Title = "Select File"
           If .ShowDialog() = DialogResult.OK Then txtFile.Text = .FileName
         End With

@@ -42,6 +42,11 @@ Public Class ConfigurationTests
                                                                            e.cmbBox1.Text = "Debug"
                                                                            e.btnOK.PerformClick()
                                                                          End Sub)
+                                                EditRow(p, "LogPath", Sub(e)
+                                                                        WhenShown(Of Form)(Sub(d) d.Controls.OfType(Of Button)().First(Function(b) b.Text = "Cancel").PerformClick(), "DialogForm")
+                                                                        e.btnSelectFile.PerformClick()
+                                                                        e.btnCancel.PerformClick()
+                                                                      End Sub)
                                                 Answer("OK")
                                                 p.btnSave.PerformClick()
                                                 p.btnApply.PerformClick()
@@ -64,6 +69,30 @@ Public Class ConfigurationTests
       Assert.Equal({FrmLog.ErrorLevelNames("|"), "True 7 Debug", "True", "True 7"}, asSeen)
       Assert.Equal(2, Questions.Count)
       Assert.StartsWith("Some Properties are changed.", Questions(1))
+    End Sub)
+  End Sub
+
+  <Fact>
+  Public Sub TheEditDialogChangesUnitsOnlyOnOkAndKeepsDecimalPlacesThatAreNoNumber()
+    OnUiThread(Sub()
+      Dim p As New ModWitz.MyParameters()
+      Dim oEpsilon As frmParameter.lParameter = Nothing
+      p.TryGetValue("Epsilon", oEpsilon)
+      Dim oUnit As New frmParameter.Sp3dUnit(UnitType.Distance) With {.iPrimaryUnit = UnitName.DISTANCE_METER, .dDecimalPlaces = 3}
+      Dim sMsg As String = "", sNew As String = ""
+      WhenShown(Of frmParamsEdit2)(Sub(e)
+                                     e.cmbPrimary.SelectedIndex = e.cmbPrimary.Items.IndexOf("DISTANCE_MILLIMETER")
+                                     e.btnCancel.PerformClick()
+                                   End Sub)
+      Dim iCancel As Integer = New frmParamsEdit2().Edit(sMsg, oEpsilon, "0.005", sNew, oUnit)
+      WhenShown(Of frmParamsEdit2)(Sub(e)
+                                     e.txtDecimalPlaces.Text = "-"
+                                     e.btnOK.PerformClick()
+                                   End Sub)
+      Dim iOk As Integer = New frmParamsEdit2().Edit(sMsg, oEpsilon, "0.005", sNew, oUnit)
+      Rethrow()
+      Assert.Equal({0, 0}, {iCancel, iOk})
+      Assert.Equal({CObj(UnitName.DISTANCE_METER), 3S}, {CObj(oUnit.iPrimaryUnit), oUnit.dDecimalPlaces})
     End Sub)
   End Sub
 
