@@ -1385,7 +1385,7 @@ NextString:
                 If ExtraTag IsNot Nothing Then
                     If TypeOf oPar.oObject Is scInterface Then
                         Dim oi As scInterface = oPar.oObject
-                        oi.Tag(sName) = ExtraTag
+                        oi.Tag(oPar.sInternal) = ExtraTag
                     End If
                 End If
                 oPar.sCodelist = sCodeList
@@ -1416,7 +1416,7 @@ NextString:
 
                         ParDic.Add(sn, oPar)
                     End If
-                    ParDic.Remove(sInternalName)
+                    ParDic.Remove(If(NamesCaseInsensitive, sInternalName.ToLower, sInternalName))
                 End If
                 Return oPar
             Else
@@ -2475,11 +2475,11 @@ NextString:
                                 Else
                                     If op.oXmlnode IsNot Nothing Then
                                         For Each oAt As System.Xml.XmlNode In op.oXmlnode.Attributes
-                                            Select Case oAttr.Name
+                                            Select Case oAt.Name
                                                 Case "Name", "Value"
                                                 Case "Default", "Description", "IsDefault"
-                                                Case Else ' any attributes
-                                                    oParChild.Attributes.SetNamedItem(oAt)
+                                                Case Else ' any attributes, copied into this document
+                                                    oParChild.Attributes.SetNamedItem(oDoc.ImportNode(oAt, True))
                                             End Select
 
                                         Next oAt
@@ -2532,11 +2532,11 @@ NextString:
                         Else
                             If op.oXmlnode IsNot Nothing Then
                                 For Each oAt As System.Xml.XmlNode In op.oXmlnode.Attributes
-                                    Select Case oAttr.Name
+                                    Select Case oAt.Name
                                         Case "Name", "Value"
                                         Case "Default", "Description", "IsDefault"
-                                        Case Else ' any attributes
-                                            oParToAdd.Attributes.SetNamedItem(oAt)
+                                        Case Else ' any attributes, copied into this document
+                                            oParToAdd.Attributes.SetNamedItem(oDoc.ImportNode(oAt, True))
                                     End Select
                                 Next oAt
                                 For Each oPartNode As System.Xml.XmlNode In op.oXmlnode.ChildNodes
@@ -2620,7 +2620,7 @@ NextString:
                     For Each op As KeyValuePair(Of String, lParameter) In ParDic
                         oLp = op.Value
                         If oLp.eActive And ParameterVisibility.NotReadEnvironment Then Continue For
-                        sName = Environment.GetEnvironmentVariable(oLp.Name)
+                        sName = Environment.GetEnvironmentVariable(oLp.Name, target)
                         If sName IsNot Nothing Then
                             oLp.ValueString = sName
                         End If
@@ -2961,11 +2961,11 @@ NextString:
                     If oLp.Type.ToString = "System.Boolean" Then
                         bValue = CBool(Me(oLp.Name))
                         If sb.Length > 0 Then sb.Append(",")
-                        ' Without bAll, false flags are written as bare names. For example, a=True
-                        ' and b=False give "+a,b".
+                        ' False flags are written with a minus sign, since the setter gives a bare
+                        ' name the sign before it. For example, a=True and b=False give "+a,-b".
                         If bValue Then
                             sb.Append("+")
-                        ElseIf bAll Then
+                        Else
                             sb.Append("-")
                         End If
                         sb.Append(oLp.Name)

@@ -20,7 +20,9 @@ Public Class ParameterStoreTests
     Dim p As New ModWitz.MyParameters()
     p.Values = "Editor=""vi """"x"""", y"", HelpFile=a.pdf, UseProjection=False, OriginalPosition=True"
     Assert.Equal({"vi ""x"", y", "a.pdf"}, {p.Editor, p.HelpFile})
-    Assert.Equal({"+OriginalPosition", "SupportGetStkFileName", "UseProjection"}, p.Flags.Split(","c).OrderBy(Function(s) s.TrimStart("+"c)))
+    Assert.Equal({"+OriginalPosition", "-SupportGetStkFileName", "-UseProjection"}, p.Flags.Split(","c).OrderBy(Function(s) s.Substring(1)))
+    p.Flags = p.Flags
+    Assert.Equal({False, True, False}, {p.UseProjection, p.OriginalPosition, p.SupportGetStkFileName})
     p.Flags = "-UseProjection,OriginalPosition,+SupportGetStkFileName"
     Assert.Equal({False, False, True}, {p.Flag("UseProjection"), p.OriginalPosition, p.SupportGetStkFileName})
   End Sub
@@ -30,8 +32,8 @@ Public Class ParameterStoreTests
     Dim sFile As String = Path.Combine(NewDir(), "config.xml")
     File.WriteAllText(sFile, "<Configuration><Parameters>" &
       "<Parameter Name=""Other.Module"" Value=""keep""/>" &
-      "<Parameter Name=""HelpFile"" Value=""b.pdf"" IsDefault=""0""/>" &
-      "<Parameter Name=""Epsilon"" Value=""0.001"" IsDefault=""1""/>" &
+      "<Parameter Name=""HelpFile"" Value=""b.pdf"" IsDefault=""0"" Kind=""manual""/>" &
+      "<Parameter Name=""Epsilon"" Value=""0.001"" IsDefault=""1"" Unit=""m""/>" &
       "</Parameters><Other/></Configuration>")
     Dim p As New ModWitz.MyParameters()
     Dim sMsg As String = ""
@@ -46,6 +48,12 @@ Public Class ParameterStoreTests
     Assert.Equal("keep", oPars("Other.Module").@Value)
     Assert.Equal({"vi", "0", "notepad", "Editor to show the .fin/.stk files"}, {oPars("Editor").@Value, oPars("Editor").@IsDefault, oPars("Editor").@Default, oPars("Editor").@Description})
     Assert.Equal({"0.005", "1"}, {oPars("Epsilon").@Value, oPars("Epsilon").@IsDefault})
+
+    Dim sOther As String = Path.Combine(NewDir(), "other.xml")
+    File.WriteAllText(sOther, "<Configuration><Parameters><Parameter Name=""HelpFile"" Value=""c.pdf""/></Parameters></Configuration>")
+    Assert.Equal(0, p.WriteXMLFile(sMsg, sOther))
+    oPars = XDocument.Load(sOther).Descendants("Parameter").ToDictionary(Function(x) x.@Name)
+    Assert.Equal({"b.pdf", "manual", "m"}, {oPars("HelpFile").@Value, oPars("HelpFile").@Kind, oPars("Epsilon").@Unit})
   End Sub
 
   <Fact>
@@ -71,6 +79,9 @@ Public Class ParameterStoreTests
     Environment.SetEnvironmentVariable("Editor", "ed")
     r.ReadEnvironment(sMsg, "editor")
     Assert.Equal("ed", r.Editor)
+    Environment.SetEnvironmentVariable("Editor", "vim")
+    r.ReadEnvironment(sMsg, "", EnvironmentVariableTarget.User)
+    Assert.Equal("ed", r.Editor)
   End Sub
 
   <Fact>
@@ -91,5 +102,7 @@ Public Class ParameterStoreTests
     Assert.False(p.TryGetValue("Marks", oPar))
     p.AddTransient("A note", "Note", Nothing, "", "x")
     Assert.Equal("x", p.Value("Note"))
+    p.AddComment("Rights", "Who may use it", "Access")
+    Assert.Equal({False, True}, {p.TryGetValue("Rights", oPar), p.TryGetValue("Access", oPar)})
   End Sub
 End Class
