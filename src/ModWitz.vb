@@ -139,9 +139,9 @@ Public Editor As String = "notepad"
       sOut = String.Join("", sSplit)
     End If
 
-    ' And evaluates both conditions, so a path shorter than two characters makes Substring throw.
-    If Not sOut.StartsWith("\\") And _
-      Not sOut.Substring(1, 1) = ":" Then
+    ' A path shorter than two characters has no drive letter, so it is taken as relative.
+    If Not sOut.StartsWith("\\") AndAlso _
+      Not (sOut.Length > 1 AndAlso sOut.Substring(1, 1) = ":") Then
       sOut = My.Application.Info.DirectoryPath + "\" + sOut
     End If
     Return sOut

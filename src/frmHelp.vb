@@ -138,13 +138,14 @@ the support automatically for testing purposes.  </p>
     Private Function ConvertToBas64(sPath As String) As String
       Try
 
-        Dim oFs = New System.IO.FileStream(sPath, IO.FileMode.Open, IO.FileAccess.Read)
-        ' The upper bound is Length - 1, so the array holds exactly Length bytes; a zero-byte file
-        ' gives an empty array and an empty Base64 string.
-        Dim BinaryData(oFs.Length - 1) As Byte
+        Using oFs = New System.IO.FileStream(sPath, IO.FileMode.Open, IO.FileAccess.Read)
+          ' The upper bound is Length - 1, so the array holds exactly Length bytes; a zero-byte file
+          ' gives an empty array and an empty Base64 string.
+          Dim BinaryData(oFs.Length - 1) As Byte
 
-        oFs.Read(BinaryData, 0, oFs.Length)
-        Return Convert.ToBase64String(BinaryData)
+          oFs.Read(BinaryData, 0, oFs.Length)
+          Return Convert.ToBase64String(BinaryData)
+        End Using
       Catch ex As Exception
         ' Any failure is logged and returns "", so callers cannot tell a failure from an empty
         ' file.
