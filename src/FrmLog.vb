@@ -1467,8 +1467,9 @@ Public Class FrmLog
                     r = 1
                 End If
             Else
-                ' Dates sort correctly as text because of the DateAsString layout.
-                r = [String].Compare(CType(x, ListViewItem).SubItems(col).Text, CType(y, ListViewItem).SubItems(col).Text)
+                ' Dates sort correctly as text because of the DateAsString layout. An item that is
+                ' being added has no columns yet while the sorter places it; its text counts as empty.
+                r = [String].Compare(If(CType(x, ListViewItem).SubItems.Count > col, CType(x, ListViewItem).SubItems(col).Text, ""), If(CType(y, ListViewItem).SubItems.Count > col, CType(y, ListViewItem).SubItems(col).Text, ""))
             End If
             If Not ascending Then
                 r = -r
