@@ -1342,14 +1342,14 @@ nextLine:
                             Case "HOT"
                                 If (oSupportComp.SupportsInterface("IJUAhsOperatingLoad")) Then
                                     ' HOT is multiplied by 1000 and written as text.
-                                    oSupportComp.SetPropertyValue("" & Convert.ToDouble(sData.Replace(",", "."), Globalization.CultureInfo.InvariantCulture) * 1000 & "", "IJUAhsOperatingLoad", "OperatingLoad")
+                                    oSupportComp.SetPropertyValue("" & FrmParameter.ScParameter.parCGetDouble(sData.Replace(",", ".")) * 1000 & "", "IJUAhsOperatingLoad", "OperatingLoad")
                                 End If
                             Case "TRAVEL"
                                 If (oSupportComp.SupportsInterface("IJUAhsMovement")) Then
                                     oSupportComp.SetPropertyValue(sData.Replace(".", ","), "IJUAhsMovement", "Movement")
                                 End If
                                 If (oSupportComp.SupportsInterface("IJUAhsMovementDir")) Then
-                                    If (Convert.ToDouble(sData.Replace(",", "."), Globalization.CultureInfo.InvariantCulture) < 0) Then
+                                    If (FrmParameter.ScParameter.parCGetDouble(sData.Replace(",", ".")) < 0) Then
                                         sRichtung = "Down"
                                         ' A negative TRAVEL sets direction 2 (Down); zero or
                                         ' positive sets 1 (Up).
@@ -1362,16 +1362,16 @@ nextLine:
                             Case "DEVIATION"
                                 ' Only deviations above 25 are written, as a fraction: 30 becomes
                                 ' 0.3.
-                                If (Convert.ToDouble(sData.Replace(",", "."), Globalization.CultureInfo.InvariantCulture) > 25) Then
+                                If (FrmParameter.ScParameter.parCGetDouble(sData.Replace(",", ".")) > 25) Then
                                     If (oSupportComp.SupportsInterface("IJUAhsMaxVariability")) Then
-                                        oSupportComp.SetPropertyValue("" & Convert.ToDouble(sData.Replace(",", "."), Globalization.CultureInfo.InvariantCulture) / 100 & "", "IJUAhsMaxVariability", "MaxVariability")
+                                        oSupportComp.SetPropertyValue("" & FrmParameter.ScParameter.parCGetDouble(sData.Replace(",", ".")) / 100 & "", "IJUAhsMaxVariability", "MaxVariability")
                                     End If
                                 End If
                             Case "BLOCKPOS"
                                 If (oSupportComp.SupportsInterface("IJUAhsColumnHeight") And (oInfo.mHeader.StartsWith("FSS") Or oInfo.mHeader.StartsWith("FSP"))) Then
                                     ' BLOCKPOS is taken in millimetres. Einbaumass 0.4 and
                                     ' BLOCKPOS 50 give ColumnHeight 0.45.
-                                    oSupportComp.SetPropertyValue(Einbaumass + Convert.ToDouble(sData.Replace(",", "."), Globalization.CultureInfo.InvariantCulture) / 1000, "IJUAhsColumnHeight", "ColumnHeight")
+                                    oSupportComp.SetPropertyValue(Einbaumass + FrmParameter.ScParameter.parCGetDouble(sData.Replace(",", ".")) / 1000, "IJUAhsColumnHeight", "ColumnHeight")
                                 End If
 
                             Case "EXCESSTRAVUP"
@@ -1514,7 +1514,7 @@ nextLine:
         End If
         Dim sc As String = ""
         For i As Integer = 0 To 2
-            If (Convert.ToDouble(sArr(i).Replace(",", "."), Globalization.CultureInfo.InvariantCulture) < Convert.ToDouble(sArr(i + 3).Replace(",", "."), Globalization.CultureInfo.InvariantCulture)) Then
+            If (FrmParameter.ScParameter.parCGetDouble(sArr(i).Replace(",", ".")) < FrmParameter.ScParameter.parCGetDouble(sArr(i + 3).Replace(",", "."))) Then
                 sc = sArr(i + 3)
                 sArr(i + 3) = sArr(i)
                 sArr(i) = sc
