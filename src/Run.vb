@@ -49,7 +49,7 @@ Public Class Run
     ' to the current gFrmLog.
     gParameters = New MyParameters(True)  ' 16.10.07 For compatibility remark
     'When transported to Documentation Client the last argument 
-    'has to be omitted. This is for ITEM-13
+    'has to be omitted.
 
     'Note that a journal macro, when defined, 
     'overrides the xml-file.
@@ -192,8 +192,8 @@ Public Class Run
   End Sub
 
   Protected Overrides Sub OnKeyDown(ByVal e As Ingr.SP3D.Common.Client.BaseGraphicCommand.KeyEventArgs)
-    ' 27 is the Escape key code, the same key OnKeyUp uses to stop the command.
-    If e.KeyValue = 27 Then
+    ' The same key that OnKeyUp uses to stop the command.
+    If e.KeyValue = Keys.Escape Then
       returnToForm()
     End If
   End Sub
