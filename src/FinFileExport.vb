@@ -422,7 +422,7 @@ Public Class FinFileExport
             Dim p1 As Position = Nothing
             ' Foot of the perpendicular from the support onto the line through edge iStart. Edge
             ' iEnd gives the second base point.
-            Dim iReturn1 As Long = FussPunkt(p1, oV4, oV2, oV3)
+            FussPunkt(p1, oV4, oV2, oV3)
             p1.Get(xB2, yB2, zB2)
 
             oV2 = New Position
@@ -431,7 +431,7 @@ Public Class FinFileExport
             oV3 = New Position
             oV3.Set(EndPoints(iEnd).X, EndPoints(iEnd).Y, EndPoints(iEnd).Z)
             Dim p2 As Position = Nothing
-            Dim iReturn2 As Long = FussPunkt(p2, oV4, oV2, oV3)
+            FussPunkt(p2, oV4, oV2, oV3)
             p2.Get(xB2M, yB2M, zB2M)
             Exit Sub
         End If

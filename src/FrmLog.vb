@@ -171,7 +171,6 @@ Public Class FrmLog
     Public Function Output(ByVal sText As String, Optional ByVal eState As ErrorStates = ErrorStates.ES_Warning, Optional ByVal sDebugMode As String = "") As String
         Dim TextOut As Entry
         Dim sBld As Text.StringBuilder = New Text.StringBuilder
-        Dim sOutput As String
 
         ' Return Input or modified input with error description
         Output = sText

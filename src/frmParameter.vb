@@ -2391,12 +2391,10 @@ NextString:
                              Optional ByVal sPath As String = "Configuration/Parameters", _
                              Optional ByVal bOverwriteAll As Boolean = False, Optional ByRef oNodeForSave As System.Xml.XmlNode = Nothing) As Integer
 
-            Dim oNodeT As System.Xml.XmlNode
             Dim oParChild As System.Xml.XmlNode
             Dim oAttr As System.Xml.XmlNode
             Dim oAttrDef As System.Xml.XmlNode
             Dim oParToAdd As System.Xml.XmlNode
-            Dim sV As String
             Dim sName As String
             Dim op As lParameter
             Dim sTmp As String = ""

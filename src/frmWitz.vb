@@ -1016,7 +1016,6 @@ Public Class frmWitz
     End Sub
 
     Private Sub btnLogImport_Click(sender As Object, e As EventArgs) Handles btnLogImport.Click, btnExportLog.Click
-        Dim sError As String = ""
         Application.DoEvents()
         ToolStripStatusLabel1.Text = gFrmLog.ShowLog(True)
     End Sub
@@ -1081,7 +1080,6 @@ Public Class frmWitz
     ''' Left double-click shows the log; right double-click opens the parameter editor.
     ''' </summary>
     Private Sub StatusStrip1_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles StatusStrip1.MouseDoubleClick
-        Dim sError As String = ""
         Application.DoEvents()
         If e.Button = Windows.Forms.MouseButtons.Left Then
             ToolStripStatusLabel1.Text = gFrmLog.ShowLog(True)
