@@ -19,7 +19,7 @@ Public Class FinFile
 
     Private dicFinKeys As Dictionary(Of String, FinAction) = Nothing
 
-    Shared Sep = New Char() {CChar(" ")}
+    Shared Sep = New Char() {" "c}
     ''' <summary>
     ''' Shared by all instances. The section named by the last BEGIN line decides where COUNT and
     ''' data lines go, also across files.
@@ -611,7 +611,7 @@ nextLine:
                     stype = "F1" 'Default
                 End If
                 Dim s() As String = sIn.Split(New Char() {"."c})
-                Dim t() As String = s(0).Split(New Char() {CChar(" ")})
+                Dim t() As String = s(0).Split(New Char() {" "c})
                 s(0) = s(0).Replace(" ", "_A-")
                 sIn = t(0) & "_A-" & t(1) & "_" & stype
                 sParts = t(0) & "_B-" & t(1) & "_" & stype
@@ -822,7 +822,7 @@ nextLine:
                     sData = sData.Substring(i + 1)
                     ' Entries are keyed by the first field after DATA. A repeated reference number
                     ' throws and stops the whole placement.
-                    Dim s() As String = sData.Split(CChar(";"))
+                    Dim s() As String = sData.Split(";"c)
                     Dim sRefNum = s(0).Trim
                     dicCadData.Add(sRefNum, sData)
                 End If
@@ -839,7 +839,7 @@ nextLine:
                     ' The PART fields are the number in the string, the quantity and the maker's
                     ' type. A non-numeric quantity makes MyPartInfo throw and stops the whole
                     ' placement.
-                    Dim s() As String = sData.Split(CChar(";"))
+                    Dim s() As String = sData.Split(";"c)
                     Dim sOrgNum = s(0).Trim
                     Dim sPartNum = s(1).Trim
                     Dim sTyp = s(2).Trim

@@ -61,7 +61,7 @@ Public Class FinFileExport
                     sw.WriteLine("END PROJECT-DATA")
 
                     sw.WriteLine("BEGIN ASSEMBLY-DATA")
-                    sw.WriteLine(" NAME          " & CType(m_DesignSupport, BusinessObject).ToString)
+                    sw.WriteLine(" NAME          " & m_DesignSupport.ToString)
                     sw.WriteLine(" DRAWING       ")
                     sw.WriteLine(" CALCNR        ")
                     sw.WriteLine(" NODENUMB      ")
@@ -73,7 +73,7 @@ Public Class FinFileExport
                     sw.WriteLine(" LOAD-TYPE     " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "LOAD_TYPE", 1, 0))
                     sw.WriteLine(" SPRINGRATE_G  " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "SPRINGRATE_G", 1, 0))
                     sw.WriteLine(" FH_TYP        " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "FH_TYP", 1, 0))
-                    sw.WriteLine(" SUPPORTOBID   " & CType(m_DesignSupport, BusinessObject).ObjectID.ToString)
+                    sw.WriteLine(" SUPPORTOBID   " & m_DesignSupport.ObjectID)
                     sw.WriteLine("END ASSEMBLY-DATA")
 
                     sw.WriteLine("BEGIN LOC-PLAN")
@@ -190,7 +190,7 @@ Public Class FinFileExport
                     sw.WriteLine("BEGIN REST-DATA")
                     ' Without assembly children this block stays empty, and both list counts below
                     ' are 0.
-                    If CType(m_DesignSupport, Support).AssemblyChildren.Count > 0 Then
+                    If m_DesignSupport.AssemblyChildren.Count > 0 Then
                         sw.WriteLine(" BLOCKPOS      ")
                         sw.WriteLine(" DTEMP         " & getProperty(pPiperun, "IJProcessDataInfo", "DesignMaxTemp", 1, -273.15))
                         sw.WriteLine(" DYNLOADS      " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "DYNFORCE", 1, 0))
@@ -217,7 +217,7 @@ Public Class FinFileExport
                     ' Components are grouped by BOMDescription, ignoring case, and the top Z of
                     ' each group's first component becomes its sort key. Example: A at 3, b at 1,
                     ' a at 2 gives A×2 and b×1, written as PART 1 ; 2 ; A then PART 2 ; 1 ; b.
-                    For Each oItem As SupportComponent In CType(m_DesignSupport, Support).AssemblyChildren
+                    For Each oItem As SupportComponent In m_DesignSupport.AssemblyChildren
                         If lcount2 <= 0 Then
                             iAnzahl2(lcount2) = 1
                             lList2.Add(Tuple.Create(CInt(OutDouble(oItem.Range.High.Z, 1)), oItem.BOMDescription, lcount2))
@@ -259,7 +259,7 @@ Public Class FinFileExport
                     sw.WriteLine("BEGIN CAD-OBJECTS-LIST")
                     Dim oCAD As New List(Of Tuple(Of Integer, String, Integer, Integer)) 'iOrder, Description, Top, Bottom
                     lcount2 = 0
-                    For Each oItem As SupportComponent In CType(m_DesignSupport, Support).AssemblyChildren
+                    For Each oItem As SupportComponent In m_DesignSupport.AssemblyChildren
                         ' Components whose description starts with "ZMM" are left out of the
                         ' height list but are still counted in the parts list.
                         If Left(oItem.BOMDescription, 3) <> "ZMM" Then

@@ -129,7 +129,7 @@ Public Editor As String = "notepad"
     'Replace environment variables by their value
     Dim sOut As String = sLocal
     If sOut.Contains("%") Then
-      sSplit = sOut.Split(CChar("%"))
+      sSplit = sOut.Split("%"c)
       For i = 1 To sSplit.Length - 1 Step 2
         sUpn = Environment.GetEnvironmentVariable(sSplit(i))
         If Not sUpn Is Nothing Then
