@@ -11,7 +11,7 @@ Public Class FinFileExport
     ''' </summary>
     Public Sub New(oBo As BusinessObject, sPath As String, oNode As TreeNode, ByRef sMsg As String)
         Try
-            Dim m_DesignSupport As DesignSupport = oBo
+            Dim oDesignSupport As DesignSupport = oBo
             Dim RouteFeat As RouteFeature = Nothing
             Dim pPiperun As PipeRun = Nothing
             Dim BA1X, BA1Y, BA1Z, BA2X, BA2Y, BA2Z As Double
@@ -19,7 +19,7 @@ Public Class FinFileExport
 
             ' The first supported object with exactly one path-system relation becomes RouteFeat
             ' and supplies pPiperun. The parameter oBo is reused as the loop variable.
-            For Each oBo In m_DesignSupport.SupportedObjects
+            For Each oBo In oDesignSupport.SupportedObjects
                 Dim oRel As RelationCollection = oBo.GetRelationship("PathSpecification", "thePathSystemInfo")
                 If oRel IsNot Nothing Then
                     If oRel.TargetObjects.Count = 1 Then
@@ -36,7 +36,7 @@ Public Class FinFileExport
 
             ' Keeps at most two supporting members, so iCount ends as 0, 1 or 2. An object that
             ' cannot convert to MemberPart throws and ends in the Catch.
-            For Each oBo In m_DesignSupport.SupportingObjects
+            For Each oBo In oDesignSupport.SupportingObjects
                 pStruct(iCount) = oBo
                 iCount = iCount + 1
                 If iCount > 1 Then Exit For
@@ -56,24 +56,24 @@ Public Class FinFileExport
                     sw.WriteLine("BEGIN PROJECT-DATA")
                     sw.WriteLine(" PROJNAME      " & MiddleServiceProvider.SiteMgr.ActiveSite.ActivePlant.Name)
                     sw.WriteLine(" PROJDIRECTORY ")
-                    sw.WriteLine(" PIPENAME      " & m_DesignSupport.PrimaryRunName)
+                    sw.WriteLine(" PIPENAME      " & oDesignSupport.PrimaryRunName)
                     sw.WriteLine(" QUELLE        5")
                     sw.WriteLine("END PROJECT-DATA")
 
                     sw.WriteLine("BEGIN ASSEMBLY-DATA")
-                    sw.WriteLine(" NAME          " & m_DesignSupport.ToString)
+                    sw.WriteLine(" NAME          " & oDesignSupport.ToString)
                     sw.WriteLine(" DRAWING       ")
                     sw.WriteLine(" CALCNR        ")
                     sw.WriteLine(" NODENUMB      ")
-                    sw.WriteLine(" LK_Typ        " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "LK_Typ", 1, 0))
-                    sw.WriteLine(" LK_NUM        " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "LK_NUM", 1, 0))
+                    sw.WriteLine(" LK_Typ        " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "LK_Typ", 1, 0))
+                    sw.WriteLine(" LK_NUM        " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "LK_NUM", 1, 0))
                     sw.WriteLine(" RH_B_TYP      ")
-                    sw.WriteLine(" RH_TYP        " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "RH_TYP", 1, 0))
-                    sw.WriteLine(" DISTANCE      " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "DISTANCE", 1, 0))
-                    sw.WriteLine(" LOAD-TYPE     " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "LOAD_TYPE", 1, 0))
-                    sw.WriteLine(" SPRINGRATE_G  " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "SPRINGRATE_G", 1, 0))
-                    sw.WriteLine(" FH_TYP        " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "FH_TYP", 1, 0))
-                    sw.WriteLine(" SUPPORTOBID   " & m_DesignSupport.ObjectID)
+                    sw.WriteLine(" RH_TYP        " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "RH_TYP", 1, 0))
+                    sw.WriteLine(" DISTANCE      " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "DISTANCE", 1, 0))
+                    sw.WriteLine(" LOAD-TYPE     " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "LOAD_TYPE", 1, 0))
+                    sw.WriteLine(" SPRINGRATE_G  " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "SPRINGRATE_G", 1, 0))
+                    sw.WriteLine(" FH_TYP        " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "FH_TYP", 1, 0))
+                    sw.WriteLine(" SUPPORTOBID   " & oDesignSupport.ObjectID)
                     sw.WriteLine("END ASSEMBLY-DATA")
 
                     sw.WriteLine("BEGIN LOC-PLAN")
@@ -84,7 +84,7 @@ Public Class FinFileExport
                     oDir.Length = 1
 
                     sw.WriteLine("BEGIN PIPE-DATA")
-                    Dim iPipeDia As Double = pPiperun.NPD.Size
+                    Dim dPipeDia As Double = pPiperun.NPD.Size
                     Dim sPipeUnit As String = pPiperun.NPD.Units
                     ' Units other than in and mm are logged, but still written upper-cased.
                     Select Case sPipeUnit.ToLower
@@ -95,31 +95,31 @@ Public Class FinFileExport
                     End Select
                     sw.WriteLine(" UOM            " & sPipeUnit.ToUpper)
 
-                    sw.WriteLine(" DIA            " & OutDouble(iPipeDia, 1.0))
+                    sw.WriteLine(" DIA            " & OutDouble(dPipeDia, 1.0))
                     sw.WriteLine(" POD            " & getProperty(RouteFeat, "IJRtePipePathFea", "OuterDiameter", 1000, 0))
                     sw.WriteLine(" INSULAT        " & getProperty(RouteFeat, "IJRteInsulation", "Thickness", 1000, 0))
                     ' -273.15 is the Kelvin-to-Celsius offset, where the other calls pass 0.
                     sw.WriteLine(" MEDTEMP        " & getProperty(pPiperun, "IJProcessDataInfo", "DesignMaxTemp", 1, -273.15))
                     sw.WriteLine(" SURRTEMP       ")
-                    sw.WriteLine(" PIPECENTERX    " & OutDouble(m_DesignSupport.SupportPosition.X, 1000.0))
-                    sw.WriteLine(" PIPECENTERY    " & OutDouble(m_DesignSupport.SupportPosition.Y, 1000.0))
-                    sw.WriteLine(" PIPECENTERZ    " & OutDouble(m_DesignSupport.SupportPosition.Z, 1000.0))
+                    sw.WriteLine(" PIPECENTERX    " & OutDouble(oDesignSupport.SupportPosition.X, 1000.0))
+                    sw.WriteLine(" PIPECENTERY    " & OutDouble(oDesignSupport.SupportPosition.Y, 1000.0))
+                    sw.WriteLine(" PIPECENTERZ    " & OutDouble(oDesignSupport.SupportPosition.Z, 1000.0))
                     sw.WriteLine(" FLOWDIRECTION  " & CStr(pPiperun.FlowDirection))
                     sw.WriteLine(" PIPEANGLE-X    ")
                     sw.WriteLine(" PIPEANGLE-Y    ")
                     sw.WriteLine(" PIPEORIENT     " & OutDouble(oDir.X, 1) & " " & OutDouble(oDir.Y, 1) & " " & OutDouble(oDir.Z, 1))
-                    sw.WriteLine(" VERTIKALDIR_UP " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "VERTIKALDIR_UP", 1, 0))
+                    sw.WriteLine(" VERTIKALDIR_UP " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "VERTIKALDIR_UP", 1, 0))
                     sw.WriteLine("END PIPE-DATA")
 
                     sw.WriteLine("BEGIN REQUIRED-DATA")
-                    sw.WriteLine(" FORCE_NORMAL   " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "FORCE_NORMAL", 1, 0))
-                    sw.WriteLine(" FORCE_ALL      " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "FORCE_ALL", 1, 0))
-                    sw.WriteLine(" Z_STATLOAD     " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "Z_STATLOAD", 1, 0))
-                    sw.WriteLine(" DYNFORCE       " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "DYNFORCE", 1, 0))
-                    sw.WriteLine(" MOV_NORMAL     " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "MOV_NORMAL", 1, 0))
-                    sw.WriteLine(" MOV_ALL        " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "MOV_ALL", 1, 0))
-                    sw.WriteLine(" MOV_HANGER     " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "MOV_HANGER", 1, 0))
-                    sw.WriteLine(" Z_TEST_LOAD    " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "Z_TEST_LOAD", 1, 0))
+                    sw.WriteLine(" FORCE_NORMAL   " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "FORCE_NORMAL", 1, 0))
+                    sw.WriteLine(" FORCE_ALL      " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "FORCE_ALL", 1, 0))
+                    sw.WriteLine(" Z_STATLOAD     " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "Z_STATLOAD", 1, 0))
+                    sw.WriteLine(" DYNFORCE       " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "DYNFORCE", 1, 0))
+                    sw.WriteLine(" MOV_NORMAL     " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "MOV_NORMAL", 1, 0))
+                    sw.WriteLine(" MOV_ALL        " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "MOV_ALL", 1, 0))
+                    sw.WriteLine(" MOV_HANGER     " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "MOV_HANGER", 1, 0))
+                    sw.WriteLine(" Z_TEST_LOAD    " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "Z_TEST_LOAD", 1, 0))
                     sw.WriteLine("END REQUIRED-DATA")
 
                     sw.WriteLine("BEGIN STEEL-DATA")
@@ -135,7 +135,7 @@ Public Class FinFileExport
                         getStructureEnds(pStruct(0), sp1, ep1)
                         ' bMultiple is True with two members or when projection is turned off.
                         ' With one member and projection on, the nearest-edge method is used.
-                        ComputePoints2(m_DesignSupport.SupportPosition.X, m_DesignSupport.SupportPosition.Y, m_DesignSupport.SupportPosition.Z, sp1, ep1, BA1X, BA1Y, BA1Z, BA2X, BA2Y, BA2Z, bHOR, sSect, iCount > 1 Or Not gParameters.UseProjection)
+                        ComputePoints2(oDesignSupport.SupportPosition.X, oDesignSupport.SupportPosition.Y, oDesignSupport.SupportPosition.Z, sp1, ep1, BA1X, BA1Y, BA1Z, BA2X, BA2Y, BA2Z, bHOR, sSect, iCount > 1 Or Not gParameters.UseProjection)
                         sw.WriteLine(" Ba1X " & OutDouble(BA1X, 1000))
                         sw.WriteLine(" Ba1Y " & OutDouble(BA1Y, 1000))
                         sw.WriteLine(" Ba1Z " & OutDouble(BA1Z, 1000))
@@ -163,7 +163,7 @@ Public Class FinFileExport
                             ' have been written.
                             getStructureEnds(pStruct(1), sp1, ep1)
 
-                            ComputePoints2(m_DesignSupport.SupportPosition.X, m_DesignSupport.SupportPosition.Y, m_DesignSupport.SupportPosition.Z, sp1, ep1, BA1X, BA1Y, BA1Z, BA2X, BA2Y, BA2Z, bHOR, sSect, iCount > 1 Or Not gParameters.UseProjection)
+                            ComputePoints2(oDesignSupport.SupportPosition.X, oDesignSupport.SupportPosition.Y, oDesignSupport.SupportPosition.Z, sp1, ep1, BA1X, BA1Y, BA1Z, BA2X, BA2Y, BA2Z, bHOR, sSect, iCount > 1 Or Not gParameters.UseProjection)
                             sw.WriteLine(" Ba2X " & OutDouble(BA1X, 1000))
                             sw.WriteLine(" Ba2Y " & OutDouble(BA1Y, 1000))
                             sw.WriteLine(" Ba2Z " & OutDouble(BA1Z, 1000))
@@ -190,94 +190,94 @@ Public Class FinFileExport
                     sw.WriteLine("BEGIN REST-DATA")
                     ' Without assembly children this block stays empty, and both list counts below
                     ' are 0.
-                    If m_DesignSupport.AssemblyChildren.Count > 0 Then
+                    If oDesignSupport.AssemblyChildren.Count > 0 Then
                         sw.WriteLine(" BLOCKPOS      ")
                         sw.WriteLine(" DTEMP         " & getProperty(pPiperun, "IJProcessDataInfo", "DesignMaxTemp", 1, -273.15))
-                        sw.WriteLine(" DYNLOADS      " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "DYNFORCE", 1, 0))
-                        sw.WriteLine(" HANGTYPE      " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "RH_TYP", 1, 0))
-                        sw.WriteLine(" LOADTYPE      " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "LOAD_TYPE", 1, 0))
-                        sw.WriteLine(" MAXFORCES     " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "FORCE_ALL", 1, 0))
-                        sw.WriteLine(" MAXMOVES      " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "MOV_ALL", 1, 0))
-                        sw.WriteLine(" MAXTRAVEL     " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "MOV_HANGER", 1, 0))
-                        sw.WriteLine(" OPFORCES      " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "FORCE_NORMAL", 1, 0))
-                        sw.WriteLine(" OPMOVES       " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "MOV_NORMAL", 1, 0))
+                        sw.WriteLine(" DYNLOADS      " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "DYNFORCE", 1, 0))
+                        sw.WriteLine(" HANGTYPE      " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "RH_TYP", 1, 0))
+                        sw.WriteLine(" LOADTYPE      " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "LOAD_TYPE", 1, 0))
+                        sw.WriteLine(" MAXFORCES     " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "FORCE_ALL", 1, 0))
+                        sw.WriteLine(" MAXMOVES      " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "MOV_ALL", 1, 0))
+                        sw.WriteLine(" MAXTRAVEL     " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "MOV_HANGER", 1, 0))
+                        sw.WriteLine(" OPFORCES      " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "FORCE_NORMAL", 1, 0))
+                        sw.WriteLine(" OPMOVES       " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "MOV_NORMAL", 1, 0))
                         sw.WriteLine(" SKEWPULL      ")
                         sw.WriteLine(" SRATE         ")
-                        sw.WriteLine(" STATLOAD      " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "Z_STATLOAD", 1, 0))
-                        sw.WriteLine(" TESTLOAD      " & getProperty(m_DesignSupport, "IJUAHgrDesignSupp", "Z_TEST_LOAD", 1, 0))
+                        sw.WriteLine(" STATLOAD      " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "Z_STATLOAD", 1, 0))
+                        sw.WriteLine(" TESTLOAD      " & getProperty(oDesignSupport, "IJUAHgrDesignSupp", "Z_TEST_LOAD", 1, 0))
                     End If
                     sw.WriteLine("END REST-DATA")
                     sw.WriteLine("BEGIN PARTS-LIST")
                     ' Item1 is the rounded top Z used as sort key, and Item3 is the group's index
-                    ' into iAnzahl2. Item3 is needed because sorting reorders lList2 but not
-                    ' iAnzahl2.
-                    Dim lList2 As New List(Of Tuple(Of Integer, String, Integer)) 'iOrder, Description, Lfdnr
-                    Dim lcount2 = 0
-                    Dim iAnzahl2(lcount2) As Integer
+                    ' into iAnzahl. Item3 is needed because sorting reorders lList but not
+                    ' iAnzahl.
+                    Dim lList As New List(Of Tuple(Of Integer, String, Integer)) 'iOrder, Description, Lfdnr
+                    Dim lCount = 0
+                    Dim iAnzahl(lCount) As Integer
                     ' Components are grouped by BOMDescription, ignoring case, and the top Z of
                     ' each group's first component becomes its sort key. Example: A at 3, b at 1,
                     ' a at 2 gives A×2 and b×1, written as PART 1 ; 2 ; A then PART 2 ; 1 ; b.
-                    For Each oItem As SupportComponent In m_DesignSupport.AssemblyChildren
-                        If lcount2 <= 0 Then
-                            iAnzahl2(lcount2) = 1
-                            lList2.Add(Tuple.Create(CInt(OutDouble(oItem.Range.High.Z, 1)), oItem.BOMDescription, lcount2))
-                            lcount2 = lcount2 + 1
+                    For Each oItem As SupportComponent In oDesignSupport.AssemblyChildren
+                        If lCount <= 0 Then
+                            iAnzahl(lCount) = 1
+                            lList.Add(Tuple.Create(CInt(OutDouble(oItem.Range.High.Z, 1)), oItem.BOMDescription, lCount))
+                            lCount = lCount + 1
                         Else
                             Dim bNotFound As Boolean = True
                             Dim i As Integer = 0
                             Do
-                                If String.Compare(oItem.BOMDescription, lList2(i).Item2, True) = 0 Then
-                                    iAnzahl2(i) += 1
+                                If String.Compare(oItem.BOMDescription, lList(i).Item2, True) = 0 Then
+                                    iAnzahl(i) += 1
                                     bNotFound = False
                                 Else
                                     i += 1
-                                    If i >= lcount2 Then
-                                        lList2.Add(Tuple.Create(CInt(OutDouble(oItem.Range.High.Z, 1)), oItem.BOMDescription, i))
-                                        lcount2 += 1
-                                        ReDim Preserve iAnzahl2(lcount2 - 1)
-                                        iAnzahl2(i) = 1
+                                    If i >= lCount Then
+                                        lList.Add(Tuple.Create(CInt(OutDouble(oItem.Range.High.Z, 1)), oItem.BOMDescription, i))
+                                        lCount += 1
+                                        ReDim Preserve iAnzahl(lCount - 1)
+                                        iAnzahl(i) = 1
                                         bNotFound = False
                                     End If
                                 End If
                             Loop While bNotFound
                         End If
                     Next
-                    sw.WriteLine(" COUNT  " & lcount2)
-                    If lcount2 > 0 Then
+                    sw.WriteLine(" COUNT  " & lCount)
+                    If lCount > 0 Then
                         ' Sorted ascending, then written from the end, so PART 1 is the highest
-                        ' group. The loop counts lcount2 down to 0.
-                        lList2 = lList2.OrderBy(Function(i) i.Item1).ToList
-                        Dim icount0 As Integer = 1
+                        ' group. The loop counts lCount down to 0.
+                        lList = lList.OrderBy(Function(i) i.Item1).ToList
+                        Dim iNumber As Integer = 1
                         Do
-                            sw.WriteLine(" PART   " & icount0 & " ; " & iAnzahl2(lList2(lcount2 - 1).Item3) & " ; " & lList2(lcount2 - 1).Item2 & " ;  ")
-                            lcount2 -= 1
-                            icount0 += 1
-                        Loop While lcount2 > 0
+                            sw.WriteLine(" PART   " & iNumber & " ; " & iAnzahl(lList(lCount - 1).Item3) & " ; " & lList(lCount - 1).Item2 & " ;  ")
+                            lCount -= 1
+                            iNumber += 1
+                        Loop While lCount > 0
                     End If
                     sw.WriteLine("END PARTS-LIST")
 
                     sw.WriteLine("BEGIN CAD-OBJECTS-LIST")
                     Dim oCAD As New List(Of Tuple(Of Integer, String, Integer, Integer)) 'iOrder, Description, Top, Bottom
-                    lcount2 = 0
-                    For Each oItem As SupportComponent In m_DesignSupport.AssemblyChildren
+                    lCount = 0
+                    For Each oItem As SupportComponent In oDesignSupport.AssemblyChildren
                         ' Components whose description starts with "ZMM" are left out of the
                         ' height list but are still counted in the parts list.
                         If Left(oItem.BOMDescription, 3) <> "ZMM" Then
                             oCAD.Add(Tuple.Create(CInt(OutDouble(oItem.Range.High.Z, 1)), oItem.BOMDescription, CInt(OutDouble(oItem.Range.High.Z, 1)), CInt(OutDouble(oItem.Range.Low.Z, 1))))
-                            lcount2 = lcount2 + 1
+                            lCount = lCount + 1
                         End If
                     Next
-                    sw.WriteLine(" COUNT         " & lcount2)
-                    If lcount2 > 0 Then
+                    sw.WriteLine(" COUNT         " & lCount)
+                    If lCount > 0 Then
                         oCAD = oCAD.OrderBy(Function(i) i.Item1).ToList
                         ' Heights use factor 1, so they stay in model units, unlike the ×1000
                         ' coordinate fields.
-                        Dim iz1 As Integer = CInt(OutDouble(m_DesignSupport.SupportPosition.Z, 1))
+                        Dim iz1 As Integer = CInt(OutDouble(oDesignSupport.SupportPosition.Z, 1))
                         Dim iz2 As Integer = 0
                         ' Without steel, the bottom is the highest item's lower edge if that lies
                         ' below the support; otherwise it is the lowest item's lower edge.
                         If iCount = 0 Then
-                            If oCAD(lcount2 - 1).Item4 < iz1 Then iz2 = oCAD(lcount2 - 1).Item4 Else iz2 = oCAD(0).Item4
+                            If oCAD(lCount - 1).Item4 < iz1 Then iz2 = oCAD(lCount - 1).Item4 Else iz2 = oCAD(0).Item4
                         Else
                             ' With two members BA1Z holds the second member's value, because the
                             ' second ComputePoints2 call overwrites it. The bottom height
@@ -291,21 +291,21 @@ Public Class FinFileExport
                             iz2 = idummy
                         End If
 
-                        Dim icount0 As Integer = 1
+                        Dim iNumber As Integer = 1
                         Do
                             ' The first object written is the highest and takes the top iz1, the
                             ' last takes the bottom iz2, and the rest get 0. With a single object
                             ' only the first branch runs, so iz2 is not written.
-                            If icount0 = 1 Then
-                                sw.WriteLine(" OBJECT   " & icount0 & " ; 0 ; " & oCAD(lcount2 - 1).Item1 & " ; " & iz1)
-                            ElseIf lcount2 = 1 Then
-                                sw.WriteLine(" OBJECT   " & icount0 & " ; 0 ; " & oCAD(lcount2 - 1).Item1 & " ; " & iz2)
+                            If iNumber = 1 Then
+                                sw.WriteLine(" OBJECT   " & iNumber & " ; 0 ; " & oCAD(lCount - 1).Item1 & " ; " & iz1)
+                            ElseIf lCount = 1 Then
+                                sw.WriteLine(" OBJECT   " & iNumber & " ; 0 ; " & oCAD(lCount - 1).Item1 & " ; " & iz2)
                             Else
-                                sw.WriteLine(" OBJECT   " & icount0 & " ; 0 ; " & oCAD(lcount2 - 1).Item1 & " ; 0")
+                                sw.WriteLine(" OBJECT   " & iNumber & " ; 0 ; " & oCAD(lCount - 1).Item1 & " ; 0")
                             End If
-                            lcount2 -= 1
-                            icount0 += 1
-                        Loop While lcount2 > 0
+                            lCount -= 1
+                            iNumber += 1
+                        Loop While lCount > 0
                     End If
                     sw.WriteLine("END CAD-OBJECTS-LIST")
 
