@@ -11,7 +11,6 @@ Public Class FinFile
     Public Shared TestIndex As Integer = -1
 
     Private Class FinAction
-        Public x As Integer     'Dummy variable
         Public Overridable Sub Add(ByVal s As String)
 
         End Sub
@@ -48,7 +47,7 @@ Public Class FinFile
         Inherits FinAction
         Public CountParts As Integer = -1
         Public CountObjects As Integer = -1
-        Public countCatData As Integer = -1
+        Public CountCadData As Integer = -1
         Public Overrides Sub Add(ByVal s As String)
             Dim asRet() As String = s.Split(Sep, StringSplitOptions.RemoveEmptyEntries)
             ' COUNT applies to the section of the last BEGIN. Counts in other sections are
@@ -60,7 +59,7 @@ Public Class FinFile
                 Case "CAD-OBJECTS-LIST"
                     CountObjects = iCount
                 Case "CAD-DATA-LIST"
-                    countCatData = iCount
+                    CountCadData = iCount
             End Select
 
         End Sub
@@ -68,21 +67,21 @@ Public Class FinFile
 
     Private oFinActionCount As New FinActionCount
 
-    Private Class FinactionPart
+    Private Class FinActionPart
         Inherits FinAction
         Public PartList As New Collection(Of String)
         Public Overrides Sub Add(ByVal s As String)
             PartList.Add(s)
         End Sub
     End Class
-    Private oFinActionPart As New FinactionPart
+    Private oFinActionPart As New FinActionPart
 
     Private Class FinActionEnd
         Inherits FinAction
     End Class
 
     Private Class myCatObject
-        Public Teilnummber As Integer
+        Public Teilnummer As Integer
         Public BauteilKenner As Integer
         Public TeilInStrang As Integer
         Public Rotation As Double
@@ -97,7 +96,7 @@ Public Class FinFile
                 ' Substring(6) skips the OBJECT key, and eight ";" fields are expected. A parse
                 ' failure is logged, and the object is still listed with the fields read so far.
                 Dim s() As String = sIn.Substring(6).Split(New Char() {";"c})
-                Teilnummber = CInt(s(0).Trim())
+                Teilnummer = CInt(s(0).Trim())
                 BauteilKenner = CInt(s(1).Trim())
                 TeilInStrang = CInt(s(2).Trim())
                 ' Degrees become radians and millimetres become metres: 90 gives 1.5708, and 250
@@ -139,16 +138,16 @@ Public Class FinFile
         End Function
     End Class
 
-    Private Class FinactionObject
+    Private Class FinActionObject
         Inherits FinAction
-        Public ObjectListC As New Collection(Of myCatObject)
+        Public ObjectList As New Collection(Of myCatObject)
         Private LastObject As myCatObject = Nothing
         ''' <summary>
         ''' Links each object to the one before it in file order.
         ''' </summary>
         Public Overrides Sub Add(ByVal s As String)
             Dim myObj As New myCatObject(s)
-            ObjectListC.Add(myObj)
+            ObjectList.Add(myObj)
             If Not LastObject Is Nothing Then
                 myObj.Before = LastObject
                 LastObject.After = myObj
@@ -156,7 +155,7 @@ Public Class FinFile
             LastObject = myObj
         End Sub
     End Class
-    Private oFinActionObject As New FinactionObject
+    Private oFinActionObject As New FinActionObject
 
     Private Class FinActionCadData
         Inherits FinAction
@@ -171,7 +170,7 @@ Public Class FinFile
             End Select
         End Sub
     End Class
-    Private oFinActionCatData As New FinActionCadData
+    Private oFinActionCadData As New FinActionCadData
 
     Private Class FinActionSupportObid
         Inherits FinAction
@@ -361,7 +360,7 @@ Public Class FinFile
                 dicFinKeys.Add("PART", oFinActionPart)
                 dicFinKeys.Add("END", New FinActionEnd)
                 dicFinKeys.Add("OBJECT", oFinActionObject)
-                dicFinKeys.Add("DATA", oFinActionCatData)
+                dicFinKeys.Add("DATA", oFinActionCadData)
                 dicFinKeys.Add("SUPPORTOBID", oFinActionSupportObid)
                 dicFinKeys.Add("FH_TYP", oFinActionAddData)
                 dicFinKeys.Add("HOT", oFinActionAddData)
@@ -771,11 +770,11 @@ nextLine:
             If oFinActionPart.PartList.Count <> oFinActionCount.CountParts Then
                 gFrmLog.Output("Invalid number of parts: count = " & oFinActionCount.CountParts & ", but " & oFinActionPart.PartList.Count & " foun.", FrmLog.ErrorStates.ES_Debug, "")
             End If
-            If oFinActionObject.ObjectListC.Count <> oFinActionCount.CountObjects Then
-                gFrmLog.Output("Invalid number of objects: count = " & oFinActionCount.CountObjects & ", but " & oFinActionObject.ObjectListC.Count & " foun.", FrmLog.ErrorStates.ES_Debug, "")
+            If oFinActionObject.ObjectList.Count <> oFinActionCount.CountObjects Then
+                gFrmLog.Output("Invalid number of objects: count = " & oFinActionCount.CountObjects & ", but " & oFinActionObject.ObjectList.Count & " foun.", FrmLog.ErrorStates.ES_Debug, "")
             End If
-            If oFinActionCatData.CadDataList.Count <> oFinActionCount.countCatData Then
-                gFrmLog.Output("Invalid number of parts: count = " & oFinActionCount.countCatData & ", but " & oFinActionCatData.CadDataList.Count & " foun.", FrmLog.ErrorStates.ES_Debug, "")
+            If oFinActionCadData.CadDataList.Count <> oFinActionCount.CountCadData Then
+                gFrmLog.Output("Invalid number of parts: count = " & oFinActionCount.CountCadData & ", but " & oFinActionCadData.CadDataList.Count & " foun.", FrmLog.ErrorStates.ES_Debug, "")
             End If
             ' mSupport must be set. Without a support, the calls below throw and the file ends as
             ' ComponentsPlaceInError.
@@ -812,7 +811,7 @@ nextLine:
             Dim oCat As CatalogBaseHelper = New CatalogBaseHelper(Ingr.SP3D.Common.Client.Services.ClientServiceProvider.WorkingSet.ActiveConnection)
             Dim dicMyPartList As New Dictionary(Of String, MyPartInfo)
             Dim dicCadData As New Dictionary(Of String, String)
-            For Each sData As String In oFinActionCatData.CadDataList
+            For Each sData As String In oFinActionCadData.CadDataList
                 Dim i As Integer = sData.IndexOf(" ")
                 Dim sKey As String
                 If i < 0 Then
@@ -907,15 +906,15 @@ nextLine:
             ' Example: Query values 0.1 and 0.3 give 0.15, so y becomes -0.05 and 0.15. dMax
             ' starts at 0, so with no positive Query there is no shift.
             Dim dMax As Double = 0
-            For Each oCatObj As myCatObject In oFinActionObject.ObjectListC
+            For Each oCatObj As myCatObject In oFinActionObject.ObjectList
                 Dim d As Double = oCatObj.Query
                 If (d > dMax) Then
                     dMax = d
                 End If
             Next
             dMax = 0.5 * dMax
-            For Each oCatObj As myCatObject In oFinActionObject.ObjectListC
-                Dim sPartNum As String = CStr(oCatObj.Teilnummber)
+            For Each oCatObj As myCatObject In oFinActionObject.ObjectList
+                Dim sPartNum As String = CStr(oCatObj.Teilnummer)
                 ' Parts are matched by the integer text of the number. A PART line written as "07"
                 ' never matches an object with TeilInStrang 7, and that object is reported as not
                 ' found.
