@@ -893,43 +893,43 @@ Public Class FrmLog
         ' Finds information in registry
 
         FindSP3dVersion = ""
-        Dim keySftware As Microsoft.Win32.RegistryKey = Nothing
+        Dim keySoftware As Microsoft.Win32.RegistryKey = Nothing
         ' Tries the version key under the current user, then the local machine, then the same
         ' paths under Wow6432Node.
         Try
-            keySftware = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\Intergraph\SP3D\Core\Version")
+            keySoftware = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\Intergraph\SP3D\Core\Version")
         Catch ex As Exception
             ' Practically not possible. Just to confirm it cannot happen ... 
         End Try
-        If keySftware Is Nothing Then
+        If keySoftware Is Nothing Then
             Try
                 ' then try the local machine
-                keySftware = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Intergraph\SP3D\Core\Version")
+                keySoftware = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Intergraph\SP3D\Core\Version")
             Catch ex As Exception
                 ' Practically not possible. Just to confirm it cannot happen ... 
             End Try
         End If
-        If keySftware Is Nothing Then
+        If keySoftware Is Nothing Then
             Try
                 ' 32 bit registry view
-                keySftware = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\Wow6432Node\Intergraph\SP3D\Core\Version")
+                keySoftware = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\Wow6432Node\Intergraph\SP3D\Core\Version")
             Catch ex As Exception
                 ' Practically not possible. Just to confirm it cannot happen ... 
             End Try
         End If
-        If keySftware Is Nothing Then
+        If keySoftware Is Nothing Then
             Try
                 ' 32 bit registry view
-                keySftware = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\Intergraph\SP3D\Core\Version")
+                keySoftware = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\Intergraph\SP3D\Core\Version")
             Catch ex As Exception
                 ' Practically not possible. Just to confirm it cannot happen ... 
             End Try
         End If
 
-        If keySftware IsNot Nothing Then
+        If keySoftware IsNot Nothing Then
             ' GetValue("") reads the key's default value. "" is returned when no key is found.
-            FindSP3dVersion = keySftware.GetValue("")
-            keySftware.Close()
+            FindSP3dVersion = keySoftware.GetValue("")
+            keySoftware.Close()
         End If
 
         Return FindSP3dVersion

@@ -135,7 +135,7 @@ the support automatically for testing purposes.  </p>
       Me.Close()
     End Sub
 
-    Private Function ConvertToBas64(sPath As String) As String
+    Private Function ConvertToBase64(sPath As String) As String
       Try
 
         Using oFs = New System.IO.FileStream(sPath, IO.FileMode.Open, IO.FileAccess.Read)
@@ -176,7 +176,7 @@ the support automatically for testing purposes.  </p>
           End Select
         End With
 
-        Dim sBase64 As String = ConvertToBas64(sPath)
+        Dim sBase64 As String = ConvertToBase64(sPath)
         ' Clipboard.SetText rejects an empty string, so a failed conversion or an empty file ends
         ' in the catch below, and the message box is not shown.
         Clipboard.SetText(sBase64)

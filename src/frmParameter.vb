@@ -257,14 +257,14 @@ NextString:
                     iOp = CInt(value)
                 Else
                     Dim oCS As Ingr.SP3D.Common.Middle.Services.UnitName
-                    For Each ttmp As System.Reflection.FieldInfo In oCS.GetType.GetFields
-                        If ttmp.IsLiteral Then
-                            Dim sName As String = ttmp.Name
+                    For Each oField As System.Reflection.FieldInfo In oCS.GetType.GetFields
+                        If oField.IsLiteral Then
+                            Dim sName As String = oField.Name
                             If sName = value Then
-                                iOp = ttmp.GetValue(Nothing)
+                                iOp = oField.GetValue(Nothing)
                             End If
                         End If
-                    Next ttmp
+                    Next oField
                 End If
                 Select Case i
                     Case 1
@@ -293,18 +293,18 @@ NextString:
             ' without setting the flag.
             If sNew = iUnitOld.ToString Then Return iUnitOld
             Dim oCS As Ingr.SP3D.Common.Middle.Services.UnitName
-            For Each ttmp As System.Reflection.FieldInfo In oCS.GetType.GetFields
-                If ttmp.IsLiteral Then
-                    Dim sName As String = ttmp.Name
+            For Each oField As System.Reflection.FieldInfo In oCS.GetType.GetFields
+                If oField.IsLiteral Then
+                    Dim sName As String = oField.Name
                     If sName = sNew Then
                         Dim iOp As Ingr.SP3D.Common.Middle.Services.UnitName
-                        iOp = ttmp.GetValue(Nothing)
+                        iOp = oField.GetValue(Nothing)
                         ' The flag is only ever set to True, so the caller must start with False.
                         bIsModified = True
                         Return iOp
                     End If
                 End If
-            Next ttmp
+            Next oField
             Return iUnitOld
         End Function
         ''' <summary>
@@ -321,16 +321,16 @@ NextString:
             Dim sName As String = CType(iOp, Ingr.SP3D.Common.Middle.Services.UnitType).ToString.ToUpper.Replace("_", "")
             Dim colR As New Collection
             Dim oCS As Ingr.SP3D.Common.Middle.Services.UnitName
-            For Each ttmp As System.Reflection.FieldInfo In oCS.GetType.GetFields
-                If ttmp.IsLiteral Then
-                    Dim sName1 As String = ttmp.Name
+            For Each oField As System.Reflection.FieldInfo In oCS.GetType.GetFields
+                If oField.IsLiteral Then
+                    Dim sName1 As String = oField.Name
                     If sName1.Replace("_", "").StartsWith(sName) Or _
                             sName1.ToLower = "usedefault" Then
                         ' Only the names are added, without keys.
-                        colR.Add(ttmp.Name)
+                        colR.Add(oField.Name)
                     End If
                 End If
-            Next ttmp
+            Next oField
             Return colR
         End Function
     End Class
@@ -600,12 +600,12 @@ NextString:
                     Case "Ingr.SP3D.Common.Middle.BusinessObject"
                     Case "System.Enum"
                         ' Uses the first literal field that GetFields returns.
-                        For Each ttmp As System.Reflection.FieldInfo In Me.ExactType.GetFields
-                            If ttmp.IsLiteral Then
-                                Me.Default_Value = ttmp.GetValue(Nothing)
+                        For Each oField As System.Reflection.FieldInfo In Me.ExactType.GetFields
+                            If oField.IsLiteral Then
+                                Me.Default_Value = oField.GetValue(Nothing)
                                 Exit For
                             End If
-                        Next ttmp
+                        Next oField
                     Case Else
                         Throw New Exception("Parameter " & Me.Name & ": Invalid type: " & Me.Type.ToString)
                 End Select
@@ -685,15 +685,15 @@ NextString:
                         ' listed, and 0 lists only the zero-valued literals.
                         If sCodelist IsNot Nothing AndAlso sCodelist.ToLower = "*checkbox" Then
                             Dim iValue As Integer = CInt(sValue)
-                            For Each ttmp As System.Reflection.FieldInfo In Me.ExactType.GetFields
-                                If ttmp.IsLiteral Then
-                                    Dim iTest As Integer = CInt(ttmp.GetValue(Nothing))
+                            For Each oField As System.Reflection.FieldInfo In Me.ExactType.GetFields
+                                If oField.IsLiteral Then
+                                    Dim iTest As Integer = CInt(oField.GetValue(Nothing))
                                     If (iTest And iValue) <> 0 Or (iValue = 0 And iTest = 0) Then
                                         If sm.Length > 0 Then sm.Append("+")
-                                        sm.Append(ttmp.Name)
+                                        sm.Append(oField.Name)
                                     End If
                                 End If
-                            Next ttmp
+                            Next oField
                             Return sm.ToString
                         Else
                             ' ToString of an enum value gives its name. A numeric text only
@@ -2151,11 +2151,11 @@ NextString:
                         sName = ProgramName & oLp.Name
                         Select Case oLp.Type.ToString
                             Case "System.String"
-                                Dim sofD As String = CStr(Me(oLp.Name))
-                                If sofD = oLp.Default_Value Then
+                                Dim sValue As String = CStr(Me(oLp.Name))
+                                If sValue = oLp.Default_Value Then
                                     olMgr.SetValue(sName, mCodeForDefault)
                                 Else
-                                    olMgr.SetValue(sName, sofD)
+                                    olMgr.SetValue(sName, sValue)
                                 End If
                             Case "System.Int32", "System.Int64"
                                 olMgr.SetValue(sName, CInt(Me(oLp.Name)))
@@ -2451,8 +2451,8 @@ NextString:
                                 ' IsDefault is decided by comparing formatted strings, so the
                                 ' comparison is exact text. For doubles it uses the invariant
                                 ' form.
-                                Dim sVadD As String = op.FormatValue(op.Default_Value)
-                                If oAttr.Value = sVadD Then
+                                Dim sDefault As String = op.FormatValue(op.Default_Value)
+                                If oAttr.Value = sDefault Then
                                     oAttrDef.Value = "1"
                                 Else
                                     oAttrDef.Value = "0"
@@ -2460,7 +2460,7 @@ NextString:
                                 oParChild.Attributes.SetNamedItem(oAttrDef)
                                 If bIncludeDesc Then
                                     oAttr = oDoc.CreateNode(System.Xml.XmlNodeType.Attribute, "Default", "")
-                                    oAttr.Value = sVadD
+                                    oAttr.Value = sDefault
                                     oParChild.Attributes.SetNamedItem(oAttr)
                                     oAttr = oDoc.CreateNode(System.Xml.XmlNodeType.Attribute, "Description", "")
                                     oAttr.Value = op.Comment
