@@ -101,11 +101,11 @@ Public Class FinFile
                 TeilInStrang = CInt(s(2).Trim())
                 ' Degrees become radians and millimetres become metres: 90 gives 1.5708, and 250
                 ' gives 0.25.
-                Rotation = Math.PI / 180 * Double.Parse(s(3), Globalization.CultureInfo.InvariantCulture.NumberFormat)
-                Querx = 0.001 * Double.Parse(s(4), Globalization.CultureInfo.InvariantCulture.NumberFormat)
-                Query = 0.001 * Double.Parse(s(5), Globalization.CultureInfo.InvariantCulture.NumberFormat)
-                Height = 0.001 * Double.Parse(s(6), Globalization.CultureInfo.InvariantCulture.NumberFormat)
-                Einbaumass = 0.001 * Double.Parse(s(7), Globalization.CultureInfo.InvariantCulture.NumberFormat)
+                Rotation = RADIANSPERGRAD * Double.Parse(s(3), Globalization.CultureInfo.InvariantCulture.NumberFormat)
+                Querx = METERPERMM * Double.Parse(s(4), Globalization.CultureInfo.InvariantCulture.NumberFormat)
+                Query = METERPERMM * Double.Parse(s(5), Globalization.CultureInfo.InvariantCulture.NumberFormat)
+                Height = METERPERMM * Double.Parse(s(6), Globalization.CultureInfo.InvariantCulture.NumberFormat)
+                Einbaumass = METERPERMM * Double.Parse(s(7), Globalization.CultureInfo.InvariantCulture.NumberFormat)
                 Before = Nothing
                 After = Nothing
             Catch ex As Exception
@@ -1229,8 +1229,8 @@ nextLine:
                 Case "ZTN"
                     RemoveString = "Route"
                     Dim dDia As Double = 10.5
-                    OriginalPos.Z = OriginalPos.Z + Einbaumass + 0.001 * dDia
-                    InsertPoint.Z = InsertPoint.Z + Einbaumass + 0.001 * dDia
+                    OriginalPos.Z = OriginalPos.Z + Einbaumass + METERPERMM * dDia
+                    InsertPoint.Z = InsertPoint.Z + Einbaumass + METERPERMM * dDia
                 Case "ZZF"
                     ' The twelfth character of the catalog name decides the Port1 case. For a name
                     ' like WZN_ZZF_12_0_5 from createPartName, it is the 0 of the "_0_" form. A
