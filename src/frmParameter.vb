@@ -207,7 +207,7 @@ NextString:
         Public iPrimaryUnit As Ingr.SP3D.Common.Middle.Services.UnitName
         Public iSecondaryUnit As Ingr.SP3D.Common.Middle.Services.UnitName
         Public iTertiaryUnit As Ingr.SP3D.Common.Middle.Services.UnitName
-        Public dDecimalPlaces As Short
+        Public iDecimalPlaces As Short
         ''' <summary>
         ''' Constructs an instance with a specific UnitType.
         ''' Units are set to the invalid value.
@@ -220,7 +220,7 @@ NextString:
             iPrimaryUnit = -100
             iSecondaryUnit = -100
             iTertiaryUnit = -100
-            dDecimalPlaces = -1
+            iDecimalPlaces = -1
         End Sub
         ''' <summary>
         ''' Copy constructor.
@@ -232,7 +232,7 @@ NextString:
             iPrimaryUnit = olP.iPrimaryUnit
             iSecondaryUnit = olP.iSecondaryUnit
             iTertiaryUnit = olP.iTertiaryUnit
-            dDecimalPlaces = olP.dDecimalPlaces
+            iDecimalPlaces = olP.iDecimalPlaces
         End Sub
         ''' <summary>
         ''' Returns a unit value without using a variable of the unit type.

@@ -348,9 +348,9 @@ Public Class frmParamsEdit2
     If Not mySp3dUnit Is Nothing Then
       ' Text that is not a whole number, such as "" or "-", leaves the decimal places as they are.
       Dim iChangeValue As Short
-      If Short.TryParse(txtDecimalPlaces.Text, iChangeValue) AndAlso iChangeValue <> mySp3dUnit.dDecimalPlaces Then
+      If Short.TryParse(txtDecimalPlaces.Text, iChangeValue) AndAlso iChangeValue <> mySp3dUnit.iDecimalPlaces Then
         bUnitModified = True
-        mySp3dUnit.dDecimalPlaces = iChangeValue
+        mySp3dUnit.iDecimalPlaces = iChangeValue
       End If
       mySp3dUnit.iPrimaryUnit = mySp3dUnit.CheckUnit(cmbPrimary.Text, mySp3dUnit.iPrimaryUnit, bUnitModified)
       mySp3dUnit.iSecondaryUnit = mySp3dUnit.CheckUnit(cmbSecondary.Text, mySp3dUnit.iSecondaryUnit, bUnitModified)
@@ -366,7 +366,7 @@ Public Class frmParamsEdit2
       mySp3dUnit.iPrimaryUnit = Sp3dUnitAtStart.iPrimaryUnit
       mySp3dUnit.iSecondaryUnit = Sp3dUnitAtStart.iSecondaryUnit
       mySp3dUnit.iTertiaryUnit = Sp3dUnitAtStart.iTertiaryUnit
-      mySp3dUnit.dDecimalPlaces = Sp3dUnitAtStart.dDecimalPlaces
+      mySp3dUnit.iDecimalPlaces = Sp3dUnitAtStart.iDecimalPlaces
       bUnitModified = False
     End If
     Me.Hide()
@@ -507,7 +507,7 @@ Public Class frmParamsEdit2
     cmbPrimary.Text = oSp3dUnit.iPrimaryUnit.ToString
     cmbSecondary.Text = oSp3dUnit.iSecondaryUnit.ToString
     cmbTertiary.Text = oSp3dUnit.iTertiaryUnit.ToString
-    txtDecimalPlaces.Text = oSp3dUnit.dDecimalPlaces
+    txtDecimalPlaces.Text = oSp3dUnit.iDecimalPlaces
   End Sub
 
   Private Sub cmbPrimary_SelectedIndexChanged(ByVal sender As System.Object,
@@ -544,9 +544,9 @@ Public Class frmParamsEdit2
       ' Converting empty or non-numeric text throws, and the exception is reported through
       ' Message.
       Dim iChangeValue As Short = txtDecimalPlaces.Text
-      If iChangeValue <> mySp3dUnit.dDecimalPlaces Then
+      If iChangeValue <> mySp3dUnit.iDecimalPlaces Then
         bUnitModified = True
-        mySp3dUnit.dDecimalPlaces = iChangeValue
+        mySp3dUnit.iDecimalPlaces = iChangeValue
       End If
       Dim dCurrentValue As Double = Ingr.SP3D.Common.Middle.Services.MiddleServiceProvider.UOMMgr.ParseUnit(mySp3dUnit.iSp3dType, txtBox1.Text)
       txtBox1.Text = myOp.FormatValue(dCurrentValue)

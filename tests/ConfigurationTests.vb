@@ -78,7 +78,7 @@ Public Class ConfigurationTests
       Dim p As New ModWitz.MyParameters()
       Dim oEpsilon As frmParameter.lParameter = Nothing
       p.TryGetValue("Epsilon", oEpsilon)
-      Dim oUnit As New frmParameter.Sp3dUnit(UnitType.Distance) With {.iPrimaryUnit = UnitName.DISTANCE_METER, .dDecimalPlaces = 3}
+      Dim oUnit As New frmParameter.Sp3dUnit(UnitType.Distance) With {.iPrimaryUnit = UnitName.DISTANCE_METER, .iDecimalPlaces = 3}
       Dim sMsg As String = "", sNew As String = ""
       WhenShown(Of frmParamsEdit2)(Sub(e)
                                      e.cmbPrimary.SelectedIndex = e.cmbPrimary.Items.IndexOf("DISTANCE_MILLIMETER")
@@ -92,7 +92,7 @@ Public Class ConfigurationTests
       Dim iOk As Integer = New frmParamsEdit2().Edit(sMsg, oEpsilon, "0.005", sNew, oUnit)
       Rethrow()
       Assert.Equal({0, 0}, {iCancel, iOk})
-      Assert.Equal({CObj(UnitName.DISTANCE_METER), 3S}, {CObj(oUnit.iPrimaryUnit), oUnit.dDecimalPlaces})
+      Assert.Equal({CObj(UnitName.DISTANCE_METER), 3S}, {CObj(oUnit.iPrimaryUnit), oUnit.iDecimalPlaces})
     End Sub)
   End Sub
 
