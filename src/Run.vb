@@ -1,7 +1,6 @@
 Imports System.Windows.Forms
 Imports Ingr.SP3D.Common.Client
 Imports Ingr.SP3D.Common.Middle
-Imports CmnShared = S3DObdazo.ModWitz
 
 ''' <summary>
 ''' Step command with two steps: step 0 locates designed supports in the graphic view, and step 1
